@@ -1,0 +1,16 @@
+''' <summary>
+''' Reuses the base error list, hiding Button2 and showing retry.
+''' </summary>
+Public Class AddedFilesErrorsForm
+
+   Public Sub New()
+    MyBase.New()
+
+      'This call is required by the Windows Form Designer.
+      InitializeComponent()
+
+      'Add any initialization after the InitializeComponent() call
+
+   End Sub
+
+End Class

@@ -1,0 +1,66 @@
+Partial Class ConfigForm
+    Inherits System.Windows.Forms.Form
+
+    Private WithEvents tbST2Name As TextBox
+    Private WithEvents lbST2Path As Label
+    Private WithEvents lbST2Bezeichnung As Label
+    Private WithEvents cbST2 As CheckBox
+    Private WithEvents gbST3 As System.Windows.Forms.GroupBox
+    Private WithEvents tbST3Path As System.Windows.Forms.TextBox
+    Private WithEvents tbST3Name As System.Windows.Forms.TextBox
+    Private WithEvents lbST3Path As System.Windows.Forms.Label
+    Private WithEvents lbST3Bezeichnung As System.Windows.Forms.Label
+    Private WithEvents cbST3 As System.Windows.Forms.CheckBox
+    Private WithEvents StatusLabel19 As FastFinderCommons.StatusLabel
+    Private WithEvents StatusLabel20 As FastFinderCommons.StatusLabel
+    Private WithEvents StatusLabel21 As FastFinderCommons.StatusLabel
+    Private WithEvents StatusLabel22 As FastFinderCommons.StatusLabel
+    Private WithEvents StatusLabel23 As FastFinderCommons.StatusLabel
+    Private WithEvents StatusLabel24 As FastFinderCommons.StatusLabel
+    Private WithEvents gbZeichnungen As GroupBox
+    Private WithEvents cbDraftAutomatischAktualisieren As CheckBox
+    Private WithEvents lbl03Projekt As Label
+    Friend WithEvents lbl07Titel As Label
+    Friend WithEvents lbl04Thema As Label
+    Friend WithEvents lbl08Manager As Label
+    Friend WithEvents lbl05Firma As Label
+    Friend WithEvents lbl09Kommentar As Label
+    Friend WithEvents lbl06Kategorie As Label
+    Friend WithEvents lbl10Material As Label
+    Private WithEvents TextBoxKategorie As TextBox
+    Private WithEvents TextBoxFirma As TextBox
+    Private WithEvents TextBoxThema As TextBox
+    Private WithEvents TextBoxProjekt As TextBox
+    Private WithEvents TextBoxKommentar As TextBox
+    Private WithEvents TextBoxManager As TextBox
+    Private WithEvents TextBoxTitel As TextBox
+    Private WithEvents TextBoxMaterial As TextBox
+    Private WithEvents lbEMail As Label
+    Private WithEvents CBAnwKatALL As System.Windows.Forms.CheckBox
+    Private WithEvents CBPruefMayKat As CheckBox
+    Private WithEvents AnwenderStatus0Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents AnwenderStatus1Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents AnwenderStatus5Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents AnwenderStatus4Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents AnwenderStatus3Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents AnwenderStatus2Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus5Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus4Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus3Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus2Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus1Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents PrueferStatus0Perm As AnwenderUndPrueferStatusPermissions
+    Private WithEvents BtnAbbrechen As System.Windows.Forms.Button
+    Private WithEvents BtnOK As System.Windows.Forms.Button
+    Private WithEvents BtnEntfernen As System.Windows.Forms.Button
+    Private WithEvents BtnHinzufuegen As System.Windows.Forms.Button
+    Private WithEvents tbEMail As System.Windows.Forms.TextBox
+    Private WithEvents CBAnwMayKat As System.Windows.Forms.CheckBox
+    Private WithEvents gbLizenz As System.Windows.Forms.GroupBox
+    Private WithEvents TBLizenzpfad As System.Windows.Forms.TextBox
+    Private WithEvents BtnLizenzpfad As System.Windows.Forms.Button
+    Private WithEvents gbPflichtfelder As System.Windows.Forms.GroupBox
+    Private WithEvents tpEMail As System.Windows.Forms.TabPage
+    Private WithEvents gbEMail As GroupBox
+
+End Class
