@@ -1,0 +1,2 @@
+Namespace Global.FastFinderCommons.LanguageConversion
+End Namespace
