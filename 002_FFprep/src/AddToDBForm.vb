@@ -426,10 +426,9 @@ Public Class AddToDBForm
         LabelFileName.Text = trans.late(597, "Erstelle RevisionManager.Application-Objekt...")
         LabelFileName.Refresh()
         Try
-            ' The revision manager is created from its CLSID. If that fails, the method returns
-            ' before the result lists are cleared.
-            Dim id As New Guid("DF778D19-0AA4-11D1-BC6E-0800360E1E02")
-            oRevManager = DirectCast(Activator.CreateInstance(Type.GetTypeFromCLSID(id)), RevisionManager.Application)
+            ' If creating the revision manager fails, the method returns before the result lists
+            ' are cleared.
+            oRevManager = New RevisionManager.Application
         Catch ex As Exception
             MsgBox(String.Format(trans.late(598, "Das COM-Objekt 'RevisionManager.Application' konnte nicht erstellt werden. {1}Meldung:{1} {0}{1}{1} " & _
                     trans.late(599, "Möglicherweise ist Solid Edge nicht richtig installiert, oder der Revisionmanager nicht geladen. ") & _

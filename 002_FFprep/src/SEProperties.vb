@@ -21,12 +21,12 @@ Public Class SEProperties
         If AllProperties IsNot Nothing Then
             ' The loop releases every reference the runtime callable wrapper holds, so the COM
             ' object, and with it the file, is freed before another file is opened.
-            While System.Runtime.InteropServices.Marshal.ReleaseComObject(AllProperties) > 0
+            While System.Runtime.InteropServices.Marshal.IsComObject(AllProperties) AndAlso System.Runtime.InteropServices.Marshal.ReleaseComObject(AllProperties) > 0
             End While
             AllProperties = Nothing
         End If
         Try
-            AllProperties = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(New System.Guid("AED8FE60-3129-11D1-BC83-0800360E1E02"))), SolidEdgeFileProperties.PropertySets)
+            AllProperties = New SolidEdgeFileProperties.PropertySets
         Catch ex As Exception
             ExceptionBox("", ex)
         End Try
@@ -42,7 +42,7 @@ Public Class SEProperties
                 ' come before Close.
                 AllProperties.Save()
                 AllProperties.Close()
-                While System.Runtime.InteropServices.Marshal.ReleaseComObject(AllProperties) > 0
+                While System.Runtime.InteropServices.Marshal.IsComObject(AllProperties) AndAlso System.Runtime.InteropServices.Marshal.ReleaseComObject(AllProperties) > 0
                 End While
                 AllProperties = Nothing
             End If
@@ -69,7 +69,7 @@ Public Class SEProperties
                     ' Creating the object is enough here, because the family calls take the file
                     ' name and need no opened file.
                     Try
-                        AllProperties = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(New System.Guid("AED8FE60-3129-11D1-BC83-0800360E1E02"))), SolidEdgeFileProperties.PropertySets)
+                        AllProperties = New SolidEdgeFileProperties.PropertySets
                     Catch ex As Exception
                         ExceptionBox("", ex)
                     End Try

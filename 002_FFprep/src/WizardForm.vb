@@ -105,6 +105,23 @@ Public Class WizardForm
         End Set
     End Property
 
+    ' Moves the wizard on to the given page, as when a step has finished.
+    Protected WriteOnly Property IsFinished() As TabPage
+        Set(ByVal Value As TabPage)
+            CurrentPage = Value
+        End Set
+    End Property
+
+    ' Me(IsForward) stands for CurrentPage(IsForward).
+    Protected Default Property Page(ByVal IsForward As Boolean) As TabPage
+        Get
+            Return CurrentPage(IsForward)
+        End Get
+        Set(ByVal Value As TabPage)
+            CurrentPage(IsForward) = Value
+        End Set
+    End Property
+
     Protected Overridable Function Execute(ByVal trans As FastFinderCommons.Configuration.TranslationClass) As Boolean
         ' trans must be stored before CurrentPage is set, because the setter translates the button
         ' text.
