@@ -1,2 +1,3 @@
+' Namespace imported by FFprep's WizardForm; nothing of it is used.
 Namespace Global.FastFinderCommons.LanguageConversion
 End Namespace

@@ -143,14 +143,14 @@ Public Class AddinEventsHandler
                         enabled = False
                     End Try
                     enabled = enabled AndAlso anwenderGroup >= 1
-                ' Who may categorise: PrüferUndAnwender always; Prüfer as configured; Anwender if
+                ' Who may categorise: Administrator always; Prüfer as configured; Anwender if
                 ' MayKatAll is set or if the document's constructor is the current user. Other
                 ' groups leave mayKat untouched. The same rules appear in the About case of
                 ' OnCommandWithDocument, so keep both in step.
                 Case 2 'Kategorisierung
-                    If anwenderGroup = FastFinderCommons.Configuration.UserGroup.PrüferUndAnwender Then
+                    If anwenderGroup = FastFinderCommons.Configuration.UserGroup.Administrator Then
                         ffDokument.mayKat = True 'Sonderfall: Kann durch Kopieren Kat- Daten bereitstellen
-                    ElseIf anwenderGroup = FastFinderCommons.Configuration.UserGroup.Prüfer Then
+                    ElseIf anwenderGroup = FastFinderCommons.Configuration.UserGroup.Prueferberechtigte Then
                         Dim prueferPermissions As FastFinderCommons.Configuration.PrueferPermissions =
                             Config.AsObject(FastFinderCommons.Configuration.ConfigItem.PrueferPermissions, Nothing)
                         ffDokument.mayKat = prueferPermissions.MayKat
@@ -323,9 +323,9 @@ Public Class AddinEventsHandler
                         Config.AsInteger(FastFinderCommons.Configuration.ConfigItem.UserGroup, Nothing)
 
                 Dim mayKat As Boolean = True
-                If anwenderGroup = FastFinderCommons.Configuration.UserGroup.PrüferUndAnwender Then
+                If anwenderGroup = FastFinderCommons.Configuration.UserGroup.Administrator Then
                     newFFdoc.mayKat = True 'Sonderfall: Kann durch Kopieren Kat- Daten bereitstellen
-                ElseIf anwenderGroup = FastFinderCommons.Configuration.UserGroup.Prüfer Then
+                ElseIf anwenderGroup = FastFinderCommons.Configuration.UserGroup.Prueferberechtigte Then
                     Dim prueferPermissions As FastFinderCommons.Configuration.PrueferPermissions =
                         Config.AsObject(FastFinderCommons.Configuration.ConfigItem.PrueferPermissions, Nothing)
                     newFFdoc.mayKat = prueferPermissions.MayKat
@@ -392,11 +392,11 @@ Public Class AddinEventsHandler
         Dim theFFdoc As FFDocument = New FFDocument(theDocument)
         Dim newKatForm As New KategorisierungForm
         Select Case getKatTypeFromDocumentTypeConstants(theFFdoc.SEDocument.Type)
-            Case FastFinderCommons.Configuration.KatType.Assembler
+            Case FastFinderCommons.Configuration.KatType.Baugruppe
                 newKatForm.KatTable = KatAssemb
-            Case FastFinderCommons.Configuration.KatType.Parts
+            Case FastFinderCommons.Configuration.KatType.Bauteil
                 newKatForm.KatTable = KatPart
-            Case FastFinderCommons.Configuration.KatType.Drafts
+            Case FastFinderCommons.Configuration.KatType.Zeichnung
                 newKatForm.KatTable = KatDraft
             Case Else
                 MsgBox(trans.late(767, "Dokumente diesen Typs werden nicht kategorisiert."), MsgBoxStyle.Information)
@@ -640,10 +640,10 @@ Public Class AddinEventsHandler
             Dim preDokWort = theFFdoc(FastFinderCommons.DLM.FieldIDs.preDokWort)
             Dim DokWort = theFFdoc(FastFinderCommons.DLM.FieldIDs.DokWort)
             Dim Key = theFFdoc(FastFinderCommons.DLM.FieldIDs.key)
-            Dim prüfDatum = theFFdoc(FastFinderCommons.DLM.FieldIDs.prüfDatum)
-            Dim prüfer = theFFdoc(FastFinderCommons.DLM.FieldIDs.Prüfer)
-            Dim erstelltAm = theFFdoc(FastFinderCommons.DLM.FieldIDs.ErstelltAm)
-            Dim erstelltVon = theFFdoc(FastFinderCommons.DLM.FieldIDs.ErstelltVon)
+            Dim prüfDatum = theFFdoc(FastFinderCommons.DLM.FieldIDs.GeprueftAm)
+            Dim prüfer = theFFdoc(FastFinderCommons.DLM.FieldIDs.geprueftvon)
+            Dim erstelltAm = theFFdoc(FastFinderCommons.DLM.FieldIDs.num_ErstellungsDatum)
+            Dim erstelltVon = theFFdoc(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon)
             ' The status is captured as well, because MarkAsInWork below changes the open
             ' document's status only so the copy is saved with it. The original status is restored
             ' at the end.
@@ -655,8 +655,8 @@ Public Class AddinEventsHandler
 
             Dim se_anwender = Config.AsString(FastFinderCommons.Configuration.ConfigItem.Anwender, Nothing)
             If se_anwender.Length = 0 Then se_anwender = GlobalDLM.UserName
-            Copydocument(FastFinderCommons.DLM.FieldIDs.ErstelltAm) = New FFDocument.SEPropType(Now, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.ErstelltAm))
-            Copydocument(FastFinderCommons.DLM.FieldIDs.ErstelltVon) = New FFDocument.SEPropType(se_anwender, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.ErstelltVon))
+            Copydocument(FastFinderCommons.DLM.FieldIDs.num_ErstellungsDatum) = New FFDocument.SEPropType(Now, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.num_ErstellungsDatum))
+            Copydocument(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon) = New FFDocument.SEPropType(se_anwender, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon))
 
             If newCopyForm.MarkAsInWork Then theFFdoc.SEDocument.Status = SolidEdgeFramework.DocumentStatus.igStatusInWork
             ' A failed SaveCopyAs is only reported. The database entry for the copy is still
@@ -685,10 +685,10 @@ Public Class AddinEventsHandler
             theFFdoc(FastFinderCommons.DLM.FieldIDs.preDokWort) = preDokWort
             theFFdoc(FastFinderCommons.DLM.FieldIDs.DokWort) = DokWort
             theFFdoc(FastFinderCommons.DLM.FieldIDs.key) = Key
-            theFFdoc(FastFinderCommons.DLM.FieldIDs.prüfDatum) = prüfDatum
-            theFFdoc(FastFinderCommons.DLM.FieldIDs.Prüfer) = prüfer
-            theFFdoc(FastFinderCommons.DLM.FieldIDs.ErstelltAm) = erstelltAm
-            theFFdoc(FastFinderCommons.DLM.FieldIDs.ErstelltVon) = erstelltVon
+            theFFdoc(FastFinderCommons.DLM.FieldIDs.GeprueftAm) = prüfDatum
+            theFFdoc(FastFinderCommons.DLM.FieldIDs.geprueftvon) = prüfer
+            theFFdoc(FastFinderCommons.DLM.FieldIDs.num_ErstellungsDatum) = erstelltAm
+            theFFdoc(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon) = erstelltVon
             theFFdoc.SEDocument.Status = notStatus 'zurücksetzen
         End If
     End Sub
@@ -797,10 +797,10 @@ Public Class AddinEventsHandler
                     Else
                         theFFdoc.DLMStatus = FastFinderCommons.DLM.DocumentState.unlocked
                         theFFdoc.SEDocument.Status = SolidEdgeFramework.DocumentStatus.igStatusInReview
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.Prüfer) = New FFDocument.SEPropType(prüfdialog.UserName,
-                            Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.Prüfer))
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.prüfDatum) = New FFDocument.SEPropType(Now,
-                            Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.prüfDatum))
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.geprueftvon) = New FFDocument.SEPropType(prüfdialog.UserName,
+                            Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.geprueftvon))
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.GeprueftAm) = New FFDocument.SEPropType(Now,
+                            Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.GeprueftAm))
                     End If
                     ' The mail dialog follows both handing back to the editor and handing on to a
                     ' reviewer.
@@ -844,20 +844,20 @@ Public Class AddinEventsHandler
                     Case SolidEdgeFramework.DocumentStatus.igStatusAvailable
                         theFFdoc.DLMStatus = FastFinderCommons.DLM.DocumentState.unlocked
                         theFFdoc.SEDocument.Status = SolidEdgeFramework.DocumentStatus.igStatusAvailable
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.prüfDatum) = Nothing
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.Prüfer) = Nothing
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.GeprueftAm) = Nothing
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.geprueftvon) = Nothing
                     ' Any other choice sets the Solid Edge status to Available, records the
                     ' current user and the time as reviewer, and stores the chosen status in the
                     ' database.
                     Case Else
                         theFFdoc.SEDocument.Status = SolidEdgeFramework.DocumentStatus.igStatusAvailable
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.prüfDatum) =
-                            New FFDocument.SEPropType(Now, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.prüfDatum))
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.GeprueftAm) =
+                            New FFDocument.SEPropType(Now, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.GeprueftAm))
                         Dim se_anwender = Config.AsString(FastFinderCommons.Configuration.ConfigItem.Anwender, Nothing)
                         If se_anwender.Length = 0 Then se_anwender = GlobalDLM.UserName
-                        theFFdoc(FastFinderCommons.DLM.FieldIDs.Prüfer) =
+                        theFFdoc(FastFinderCommons.DLM.FieldIDs.geprueftvon) =
                             New FFDocument.SEPropType(se_anwender,
-                                Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.Prüfer))
+                                Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.geprueftvon))
                         theFFdoc.DLMStatus = FreigabeDialog.Status
                 End Select
                 ' The wait box is closed on both success and failure.

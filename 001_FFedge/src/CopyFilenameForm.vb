@@ -27,7 +27,7 @@ Friend Class CopyFilenameForm
 
                     End Try
                 Else
-                    DoksRow.Add(DLM.FieldIDs.Extension, myExtension)
+                    DoksRow.Add(DLM.FieldIDs.Filetype, myExtension)
                     Exit For
                 End If
             Next

@@ -32,7 +32,7 @@ Partial Friend Class FFDocument
         ' the save path otherwise keeps.
         If Kopie Then
             Me(DLM.FieldIDs.kZeichenNummer) = Nothing
-            Me(DLM.FieldIDs.RevBez) = Nothing
+            Me(DLM.FieldIDs.num_DokumentenRevision) = Nothing
             Me(DLM.FieldIDs.DLM_NORM_KatNr) = Nothing
         End If
         Try
@@ -46,9 +46,9 @@ Partial Friend Class FFDocument
         ' Both the editor and the checker are set to the current user.
         Me(DLM.FieldIDs.Bearbeiter) = New SEPropType(DB.GlobalDLM.UserName, DB.Config.DokColumnByFieldID(DLM.FieldIDs.Bearbeiter))
         Me(DLM.FieldIDs.geprueftvon) = New SEPropType(DB.GlobalDLM.UserName, DB.Config.DokColumnByFieldID(DLM.FieldIDs.geprueftvon))
-        Me(DLM.FieldIDs.RevisionAm) = Nothing
+        Me(DLM.FieldIDs.num_DatumDerRevision) = Nothing
         Me(DLM.FieldIDs.RevisionVon) = Nothing
-        Me(DLM.FieldIDs.RevText) = Nothing
+        Me(DLM.FieldIDs.REVISIONSBESCHREIBUNG) = Nothing
         Me(DLM.FieldIDs.GeprueftAm) = Nothing
         Me(DLM.FieldIDs.GeometrieGeändert) = Nothing
         Me(DLM.FieldIDs.ZuletztGeändertDurchFileEDM) = Nothing
@@ -253,26 +253,26 @@ Partial Friend Class FFDocument
                         ' The checksum is taken over the internal path, which follows nextFileName
                         ' when it is set.
                         Return New SEPropType(DLM.Checksum(getPathAndNameInternal), cc)
-                    Case DLM.FieldIDs.DokumentVoll
+                    Case DLM.FieldIDs.PathAndName
                         Return New SEPropType(getPathAndNameInternal, cc)
                     Case DLM.FieldIDs.Dokument
                         Return New SEPropType(GetFileNameReal, cc)
-                    Case DLM.FieldIDs.Extension
+                    Case DLM.FieldIDs.Filetype
                         Return New SEPropType(GetExtension, cc)
-                    Case DLM.FieldIDs.Ebene1, DLM.FieldIDs.Ebene2, DLM.FieldIDs.Ebene3, DLM.FieldIDs.Ebene4, DLM.FieldIDs.Ebene5
+                    Case DLM.FieldIDs.Level0, DLM.FieldIDs.Level1, DLM.FieldIDs.Level2, DLM.FieldIDs.Level3, DLM.FieldIDs.Level4
                         ' Ebene1 to Ebene5 read entries 0 to 4 of the folder levels below the
                         ' watch folder.
-                        Dim Ebenen() As String = DB.getEbenenUnderWatchFolder(getPathAndNameReal, DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.WatchFolder))
+                        Dim Ebenen() As String = DB.getEbenenUnderWatchFolder(getPathAndNameReal, DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.WatchedFolderList))
                         Select Case fid
-                            Case DLM.FieldIDs.Ebene1
+                            Case DLM.FieldIDs.Level0
                                 Return New SEPropType(Ebenen(0), cc)
-                            Case DLM.FieldIDs.Ebene2
+                            Case DLM.FieldIDs.Level1
                                 Return New SEPropType(Ebenen(1), cc)
-                            Case DLM.FieldIDs.Ebene3
+                            Case DLM.FieldIDs.Level2
                                 Return New SEPropType(Ebenen(2), cc)
-                            Case DLM.FieldIDs.Ebene4
+                            Case DLM.FieldIDs.Level3
                                 Return New SEPropType(Ebenen(3), cc)
-                            Case DLM.FieldIDs.Ebene5
+                            Case DLM.FieldIDs.Level4
                                 Return New SEPropType(Ebenen(4), cc)
                         End Select
                     Case DLM.FieldIDs.ErstelltMitVersion
@@ -911,12 +911,12 @@ Partial Friend Class FFDocument
     ''' </summary>
     Public Property RevBez() As String
         Get
-            Return Me(DLM.FieldIDs.RevBez).asString
+            Return Me(DLM.FieldIDs.num_DokumentenRevision).asString
         End Get
         Set(ByVal value As String)
-            Me(DLM.FieldIDs.RevBez) = New SEPropType(value, DB.Config.DokColumnByFieldID(DLM.FieldIDs.RevBez))
+            Me(DLM.FieldIDs.num_DokumentenRevision) = New SEPropType(value, DB.Config.DokColumnByFieldID(DLM.FieldIDs.num_DokumentenRevision))
 
-            Me(DLM.FieldIDs.RevisionAm) = New SEPropType(Now(), DB.Config.DokColumnByFieldID(DLM.FieldIDs.RevisionAm))
+            Me(DLM.FieldIDs.num_DatumDerRevision) = New SEPropType(Now(), DB.Config.DokColumnByFieldID(DLM.FieldIDs.num_DatumDerRevision))
             ' The configured default reviser wins. The current user is used only when no default
             ' is configured.
             RevisionVon = DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.RevisionvonDefault)
@@ -955,7 +955,7 @@ Partial Friend Class FFDocument
     End Property
     Public Property RevText() As String
         Get
-            Dim FFSP As SEPropType = Me(DLM.FieldIDs.RevText)
+            Dim FFSP As SEPropType = Me(DLM.FieldIDs.REVISIONSBESCHREIBUNG)
             Dim PropName As String
             Dim RT As String
             ' When the field is empty the text is taken from the per-revision Custom property and
@@ -966,13 +966,13 @@ Partial Friend Class FFDocument
                 PropName = DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.RevDescPrefix) & RevBez & DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.RevDescSuffix)
                 RT = getPropertyByName("Custom", PropName, "")
                 If RT.Length > 0 Then
-                    Me(DLM.FieldIDs.RevText) = New SEPropType(RT, DB.Config.DokColumnByFieldID(DLM.FieldIDs.RevText))
+                    Me(DLM.FieldIDs.REVISIONSBESCHREIBUNG) = New SEPropType(RT, DB.Config.DokColumnByFieldID(DLM.FieldIDs.REVISIONSBESCHREIBUNG))
                 End If
             End If
             Return RT
         End Get
         Set(ByVal value As String)
-            Me(DLM.FieldIDs.RevText) = New SEPropType(value, DB.Config.DokColumnByFieldID(DLM.FieldIDs.RevText))
+            Me(DLM.FieldIDs.REVISIONSBESCHREIBUNG) = New SEPropType(value, DB.Config.DokColumnByFieldID(DLM.FieldIDs.REVISIONSBESCHREIBUNG))
 
             'Hier sicherheitshalber die Custom-Properties neu schreiben
             If DB.Config.AsBoolean(FastFinderCommons.Configuration.ConfigItem.SyncRevision) Then

@@ -41,41 +41,41 @@ Partial Friend Class MetadatenForm
         ButtonCancel.Text = DB.trans.late(192, "Abbrechen")
         ButtonModelToDraft.Text = DB.trans.late(890, "Von Modell übernehmen...")
         TabKennung.Text = DB.trans.late(332, "Kennung")
-        lblRevision.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.REVISION) & ":"
+        lblRevision.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_DokumentenRevision) & ":"
         lblRevisionsbeschreibung.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.REVISIONSBESCHREIBUNG) & ":"
         ' Text id 905 is shared by both file-name buttons, so changing its translation changes
         ' both.
         ButtonANrFromFile.Text = DB.trans.late(905, "aus Dateiname")
         ButtonDokuBezFromFile.Text = DB.trans.late(905, "aus Dateiname")
-        lblDokuBez.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.DOKUBEZ) & ":"
-        lblArtikelnummer.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.ANR) & ":"
-        lblProjekt.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.PROJEKT) & ":"
-        lblTitel.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.TITEL) & ":"
-        lblThema.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.THEMA) & ":"
-        lblManager.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.MANAGER) & ":"
-        lblFirma.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.FIRMA) & ":"
-        lblKommentar.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.KOMMENTAR) & ":"
+        lblDokuBez.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_DokumentenBezeichnung) & ":"
+        lblArtikelnummer.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_ArtikelNummer) & ":"
+        lblProjekt.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Projektname) & ":"
+        lblTitel.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Dokumententitel) & ":"
+        lblThema.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_UrsprungStichwort) & ":"
+        lblManager.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_ReserviertFuer) & ":"
+        lblFirma.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Zweck) & ":"
+        lblKommentar.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Kommentare) & ":"
         lblKategorie.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.KATEGORIE) & ":"
         lblMaterial.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.MATERIAL) & ":"
         TabAllgemein.Text = DB.trans.late(307, "Allgemein")
         btnErstelltJetztFuellen.Text = DB.trans.late(901, "jetzt füllen")
         Label4.Text = DB.trans.late(902, "Sind diese Felder beide leer, werden sie beim Speichern des Dokuments automatisch gefüllt.")
-        lblErstelltAm.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.ERSTELLTAM) & ":"
-        lblErstelltVon.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.ERSTELLTVON) & ":"
+        lblErstelltAm.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_ErstellungsDatum) & ":"
+        lblErstelltVon.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_ErstelltVon) & ":"
         lblGewicht.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.GEWICHT) & ":"
         lblMaterial.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.MATERIAL) & ":"
-        lblProjekt.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.PROJEKT) & ":"
+        lblProjekt.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Projektname) & ":"
         TabInfo.Text = DB.trans.late(79, "Info")
         BtnKategorisieren.Text = DB.trans.late(690, "Kategorisierung")
 
-        lblKommentar.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.KOMMENTAR) & ":"
-        lblSchluesselwoerter.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.SCHLUESSELWOERTER) & ":"
+        lblKommentar.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Kommentare) & ":"
+        lblSchluesselwoerter.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Stichwoerter) & ":"
         lblKategorie.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.KATEGORIE) & ":"
-        lblManager.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.MANAGER) & ":"
-        lblFirma.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.FIRMA) & ":"
-        lblAutor.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.AUTOR) & ":"
-        lblTitel.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.TITEL) & ":"
-        lblThema.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.THEMA) & ":"
+        lblManager.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_ReserviertFuer) & ":"
+        lblFirma.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Zweck) & ":"
+        lblAutor.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Dokumentenverantwortlicher) & ":"
+        lblTitel.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_Dokumententitel) & ":"
+        lblThema.Text = DB.Config.UserFriendlyName(DLM.FieldIDs.num_UrsprungStichwort) & ":"
         TabHauptwerte.Text = DB.trans.late(896, "Hauptwerte")
         Button4.Text = DB.trans.late(897, "aus Kategorisierung")
         Label13.Text = DB.trans.late(898, "Werte")
@@ -191,25 +191,25 @@ Partial Friend Class MetadatenForm
                                 ' first match, so if two parts share a name only the
                                 ' lower-numbered label is coloured.
                                 Select Case BEZ
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART1, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName01, Nothing)
                                         lblBenennung1.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART2, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName02, Nothing)
                                         lblBenennung2.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART3, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName03, Nothing)
                                         lblBenennung3.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART4, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName04, Nothing)
                                         lblUserDef4.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART5, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName05, Nothing)
                                         lblUserDef5.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART6, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName06, Nothing)
                                         lblUserDef6.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART7, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName07, Nothing)
                                         lblUserDef7.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART8, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName08, Nothing)
                                         lblUserDef8.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART9, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName09, Nothing)
                                         lblUserDef9.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DB.Config.AsString(Configuration.ConfigItem.USERDEF_PART10, Nothing)
+                                    Case DB.Config.AsString(Configuration.ConfigItem.UserFieldName10, Nothing)
                                         lblUserDef10.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                 End Select
                             Else
@@ -217,40 +217,40 @@ Partial Friend Class MetadatenForm
                                 ' UserFriendlyName captions shown on the labels. Renaming a
                                 ' caption in configuration does not change which row marks it.
                                 Select Case BEZ
-                                    Case DLM.DFN(DLM.FieldIDs.DOKUBEZ)
+                                    Case DLM.DFN(DLM.FieldIDs.num_DokumentenBezeichnung)
                                         lblDokuBez.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.ANR)
+                                    Case DLM.DFN(DLM.FieldIDs.num_ArtikelNummer)
                                         lblArtikelnummer.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.REVISION)
+                                    Case DLM.DFN(DLM.FieldIDs.num_DokumentenRevision)
                                         lblRevision.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                     Case DLM.DFN(DLM.FieldIDs.REVISIONSBESCHREIBUNG)
                                         lblRevisionsbeschreibung.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.PROJEKT)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Projektname)
                                         lblProjekt.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                     Case DLM.DFN(DLM.FieldIDs.MATERIAL)
                                         lblMaterial.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                     ' Weight gets no label highlight, whatever the table says.
                                     ' Its text box carries the up-to-date colouring instead.
                                     Case DLM.DFN(DLM.FieldIDs.GEWICHT)
-                                    Case DLM.DFN(DLM.FieldIDs.ERSTELLTAM)
+                                    Case DLM.DFN(DLM.FieldIDs.num_ErstellungsDatum)
                                         lblErstelltAm.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.ERSTELLTVON)
+                                    Case DLM.DFN(DLM.FieldIDs.num_ErstelltVon)
                                         lblErstelltVon.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.TITEL)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Dokumententitel)
                                         lblTitel.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.THEMA)
+                                    Case DLM.DFN(DLM.FieldIDs.num_UrsprungStichwort)
                                         lblThema.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.AUTOR)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Dokumentenverantwortlicher)
                                         lblAutor.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.MANAGER)
+                                    Case DLM.DFN(DLM.FieldIDs.num_ReserviertFuer)
                                         lblManager.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.FIRMA)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Zweck)
                                         lblFirma.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                     Case DLM.DFN(DLM.FieldIDs.KATEGORIE)
                                         lblKategorie.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.SCHLUESSELWOERTER)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Stichwoerter)
                                         lblSchluesselwoerter.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
-                                    Case DLM.DFN(DLM.FieldIDs.KOMMENTAR)
+                                    Case DLM.DFN(DLM.FieldIDs.num_Kommentare)
                                         lblKommentar.BackColor = color_Festzustellen_ob_pflichtfelder_gefuellt
                                     ' These fields are recognised but have no label on this
                                     ' form, so a mandatory flag on them shows nothing.
@@ -268,7 +268,7 @@ Partial Friend Class MetadatenForm
                                     Case DLM.DFN(DLM.FieldIDs.GEOM_SCHWERPUNKT_Z)
                                     Case DLM.DFN(DLM.FieldIDs.VERSION)
                                     Case DLM.DFN(DLM.FieldIDs.DATEINAME_OHNE_ENDUNG)
-                                    Case DLM.DFN(DLM.FieldIDs.ENDUNG)
+                                    Case DLM.DFN(DLM.FieldIDs.Filetype)
                                 End Select
                             End If
                         End If

@@ -59,9 +59,9 @@ Partial Friend Class MetadatenForm
       _FFDocument(FieldIDs.num_Zweck) = New FFDocument.SEPropType(Firma.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_Zweck))
       ' The category goes to the FirmenName field from whichever of the two controls is active.
       If Kategories.Enabled Then
-        _FFDocument(FieldIDs.num_FirmenName) = New FFDocument.SEPropType(Kategories.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_FirmenName))
+        _FFDocument(FieldIDs.Kategorie) = New FFDocument.SEPropType(Kategories.Text, DB.Config.DokColumnByFieldID(FieldIDs.Kategorie))
       Else
-        _FFDocument(FieldIDs.num_FirmenName) = New FFDocument.SEPropType(KategorieOldStyle.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_FirmenName))
+        _FFDocument(FieldIDs.Kategorie) = New FFDocument.SEPropType(KategorieOldStyle.Text, DB.Config.DokColumnByFieldID(FieldIDs.Kategorie))
       End If
       _FFDocument(FieldIDs.num_Stichwoerter) = New FFDocument.SEPropType(Stichwoerter.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_Stichwoerter))
       _FFDocument(FieldIDs.num_Kommentare) = New FFDocument.SEPropType(Anmerkungen.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_Kommentare))
@@ -231,7 +231,7 @@ Partial Friend Class MetadatenForm
               Manager.Text = PValue
             ElseIf PName = DLM.DFN(FieldIDs.num_Zweck) Then
               Firma.Text = PValue
-            ElseIf PName = DLM.DFN(FieldIDs.num_FirmenName) Then
+            ElseIf PName = DLM.DFN(FieldIDs.Kategorie) Then
               If Kategories.Enabled Then
                 Kategories.Text = PValue
               Else

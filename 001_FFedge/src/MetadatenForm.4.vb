@@ -91,11 +91,11 @@ Partial Friend Class MetadatenForm
         If Not DB.isDataAvailable Then Return Nothing
         Dim KT As DataTable
         Select Case DB.getKatTypeFromDocumentTypeConstants(FFDoc.SEDocument.Type)
-            Case KatType.Part
+            Case KatType.Bauteil
                 KT = DB.KatPart
-            Case KatType.Assembly
+            Case KatType.Baugruppe
                 KT = DB.KatAssemb
-            Case KatType.Drawing
+            Case KatType.Zeichnung
                 KT = DB.KatDraft
             Case Else
                 Return Nothing
@@ -354,11 +354,11 @@ Partial Friend Class MetadatenForm
     Private Sub BtnKategorisieren_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnKategorisieren.Click
         Dim KatForm As New KategorisierungForm()
         Select Case DB.getKatTypeFromDocumentTypeConstants(_FFDocument.SEDocument.Type)
-            Case KatType.Assembly
+            Case KatType.Baugruppe
                 KatForm.KatTable = DB.KatAssemb
-            Case KatType.Part
+            Case KatType.Bauteil
                 KatForm.KatTable = DB.KatPart
-            Case KatType.Drawing
+            Case KatType.Zeichnung
                 KatForm.KatTable = DB.KatDraft
             Case Else
                 MsgBox(trans.late(921, "Dokumente diesen Typs werden nicht kategorisiert."), MsgBoxStyle.Information)

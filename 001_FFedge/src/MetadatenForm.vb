@@ -23,28 +23,28 @@ Partial Friend Class MetadatenForm
         'DBCompleteEnter kann auch direkt als delegate uebergeben werden.
         'Das spart ein wenig Speicher, aber zum Preis der Lesbarkeit
         'da der Bezug zu den Feldnamen verloren geht
-        AssignDBComplete(Projekt, DLM.FieldIDs.Projekt)
+        AssignDBComplete(Projekt, DLM.FieldIDs.num_Projektname)
 
-        ' Each config item is numbered one higher than its field, for example Benutz1Wert with
-        ' lblUserDef2. Keep this pairing when adding fields.
-        AssignUserDefDBComplete(UserDef1, DLM.FieldIDs.Benutz1Wert, Configuration.ConfigItem.lblUserDef2, lblBenennung1)
-        AssignUserDefDBComplete(UserDef2, DLM.FieldIDs.Benutz2Wert, Configuration.ConfigItem.lblUserDef3, lblBenennung2)
-        AssignUserDefDBComplete(UserDef3, DLM.FieldIDs.Benutz3Wert, Configuration.ConfigItem.lblUserDef4, lblBenennung3)
+        ' Each user field has the config item of its caption, for example num_Userdef1 with
+        ' UserFieldName01. Keep this pairing when adding fields.
+        AssignUserDefDBComplete(UserDef1, DLM.FieldIDs.num_Userdef1, Configuration.ConfigItem.UserFieldName01, lblBenennung1)
+        AssignUserDefDBComplete(UserDef2, DLM.FieldIDs.num_Userdef2, Configuration.ConfigItem.UserFieldName02, lblBenennung2)
+        AssignUserDefDBComplete(UserDef3, DLM.FieldIDs.num_Userdef3, Configuration.ConfigItem.UserFieldName03, lblBenennung3)
 
         ' From the fourth field on, the label name matches the combobox name.
-        AssignUserDefDBComplete(UserDef4, DLM.FieldIDs.Benutz4Wert, Configuration.ConfigItem.lblUserDef5, lblUserDef4)
-        AssignUserDefDBComplete(UserDef5, DLM.FieldIDs.Benutz5Wert, Configuration.ConfigItem.lblUserDef6, lblUserDef5)
-        AssignUserDefDBComplete(UserDef6, DLM.FieldIDs.Benutz6Wert, Configuration.ConfigItem.lblUserDef7, lblUserDef6)
-        AssignUserDefDBComplete(UserDef7, DLM.FieldIDs.Benutz7Wert, Configuration.ConfigItem.lblUserDef8, lblUserDef7)
-        AssignUserDefDBComplete(UserDef8, DLM.FieldIDs.Benutz8Wert, Configuration.ConfigItem.lblUserDef9, lblUserDef8)
-        AssignUserDefDBComplete(UserDef9, DLM.FieldIDs.Benutz9Wert, Configuration.ConfigItem.lblUserDef10, lblUserDef9)
-        AssignUserDefDBComplete(UserDef10, DLM.FieldIDs.Benutz10Wert, Configuration.ConfigItem.lblUserDef11, lblUserDef10)
+        AssignUserDefDBComplete(UserDef4, DLM.FieldIDs.num_Userdef4, Configuration.ConfigItem.UserFieldName04, lblUserDef4)
+        AssignUserDefDBComplete(UserDef5, DLM.FieldIDs.num_Userdef5, Configuration.ConfigItem.UserFieldName05, lblUserDef5)
+        AssignUserDefDBComplete(UserDef6, DLM.FieldIDs.num_Userdef6, Configuration.ConfigItem.UserFieldName06, lblUserDef6)
+        AssignUserDefDBComplete(UserDef7, DLM.FieldIDs.num_Userdef7, Configuration.ConfigItem.UserFieldName07, lblUserDef7)
+        AssignUserDefDBComplete(UserDef8, DLM.FieldIDs.num_Userdef8, Configuration.ConfigItem.UserFieldName08, lblUserDef8)
+        AssignUserDefDBComplete(UserDef9, DLM.FieldIDs.num_Userdef9, Configuration.ConfigItem.UserFieldName09, lblUserDef9)
+        AssignUserDefDBComplete(UserDef10, DLM.FieldIDs.num_Userdef10, Configuration.ConfigItem.UserFieldName10, lblUserDef10)
 
-        AssignDBComplete(Titel, DLM.FieldIDs.Titel)
-        AssignDBComplete(Thema, DLM.FieldIDs.Thema)
-        AssignDBComplete(Autor, DLM.FieldIDs.Autor)
-        AssignDBComplete(Manager, DLM.FieldIDs.Manager)
-        AssignDBComplete(Firma, DLM.FieldIDs.Firma)
+        AssignDBComplete(Titel, DLM.FieldIDs.num_Dokumententitel)
+        AssignDBComplete(Thema, DLM.FieldIDs.num_UrsprungStichwort)
+        AssignDBComplete(Autor, DLM.FieldIDs.num_Dokumentenverantwortlicher)
+        AssignDBComplete(Manager, DLM.FieldIDs.num_ReserviertFuer)
+        AssignDBComplete(Firma, DLM.FieldIDs.num_Zweck)
         'Kategorien
 
         'Je nach Einstellung einschalten oder weglassen
@@ -55,7 +55,7 @@ Partial Friend Class MetadatenForm
         Dim kat As String
         ' The categories must be filled in before the Count check below, because an empty list
         ' switches to the old text box.
-        For Each kat In CType(DB.Config.AsObject(Configuration.ConfigItem.Kategorien), System.Collections.IEnumerable)
+        For Each kat In CType(DB.Config.AsObject(Configuration.ConfigItem.KategorieListe), System.Collections.IEnumerable)
             Kategories.Items.Add(kat)
         Next
 
@@ -72,7 +72,7 @@ Partial Friend Class MetadatenForm
         End If
 
         Dim st As String
-        For Each st In CType(DB.Config.AsObject(Configuration.ConfigItem.Stichwoerter), System.Collections.IEnumerable)
+        For Each st In CType(DB.Config.AsObject(Configuration.ConfigItem.SchlagwortListe), System.Collections.IEnumerable)
             Stichwoerter.Items.Add(st)
         Next
 
@@ -98,13 +98,13 @@ Partial Friend Class MetadatenForm
         End If
 
 
-        AssignDBComplete(cbAliasA, DLM.FieldIDs.AliasA)
-        AssignDBComplete(cbAliasB, DLM.FieldIDs.AliasB)
-        AssignDBComplete(cbAliasC, DLM.FieldIDs.AliasC)
-        AssignDBComplete(cbAliasD, DLM.FieldIDs.AliasD)
-        AssignDBComplete(cbAliasE, DLM.FieldIDs.AliasE)
-        AssignDBComplete(cbAliasF, DLM.FieldIDs.AliasF)
-        AssignDBComplete(cbAliasG, DLM.FieldIDs.AliasG)
+        AssignDBComplete(cbAliasA, DLM.FieldIDs.Dok_alias_A)
+        AssignDBComplete(cbAliasB, DLM.FieldIDs.Dok_alias_B)
+        AssignDBComplete(cbAliasC, DLM.FieldIDs.Dok_alias_C)
+        AssignDBComplete(cbAliasD, DLM.FieldIDs.Dok_alias_D)
+        AssignDBComplete(cbAliasE, DLM.FieldIDs.Dok_alias_E)
+        AssignDBComplete(cbAliasF, DLM.FieldIDs.Dok_alias_F)
+        AssignDBComplete(cbAliasG, DLM.FieldIDs.Dok_alias_G)
 
         ' With no column name, the Tag is Nothing. Entering this box loads nothing until the Tag
         ' is set through this overload again.
@@ -276,8 +276,8 @@ Partial Friend Class MetadatenForm
     Public WriteOnly Property Document() As FFDocument
         Set(ByVal value As FFDocument)
             _FFDocument = value
-            DokuBez.Text = value(DLM.FieldIDs.DokuBez).asString
-            ANr.Text = value(DLM.FieldIDs.ANr).asString
+            DokuBez.Text = value(DLM.FieldIDs.num_DokumentenBezeichnung).asString
+            ANr.Text = value(DLM.FieldIDs.num_ArtikelNummer).asString
             RevBez.Text = value.RevBez
             RevText.Text = value.RevText
 
@@ -286,44 +286,44 @@ Partial Friend Class MetadatenForm
                 LabelRevInfo.Text = ""
             Else
                 ' In the format string, {0} is the revision date and {1} is the user.
-                LabelRevInfo.Text = String.Format(DB.trans.late(906, "(Eingetragen von {1} am {0})"), value(DLM.FieldIDs.RevDatum).asDate, value.RevisionVon)
+                LabelRevInfo.Text = String.Format(DB.trans.late(906, "(Eingetragen von {1} am {0})"), value(DLM.FieldIDs.num_DatumDerRevision).asDate, value.RevisionVon)
             End If
 
-            Projekt.Text = value(DLM.FieldIDs.Projekt).asString
+            Projekt.Text = value(DLM.FieldIDs.num_Projektname).asString
             Material.Text = value.Material
             Gewicht.Text = value.getGewichtsAnzeige
-            UserDef1.Text = value(DLM.FieldIDs.Benutz1Wert).asString
-            UserDef2.Text = value(DLM.FieldIDs.Benutz2Wert).asString
-            UserDef3.Text = value(DLM.FieldIDs.Benutz3Wert).asString
-            UserDef4.Text = value(DLM.FieldIDs.Benutz4Wert).asString
-            UserDef5.Text = value(DLM.FieldIDs.Benutz5Wert).asString
-            UserDef6.Text = value(DLM.FieldIDs.Benutz6Wert).asString
-            UserDef7.Text = value(DLM.FieldIDs.Benutz7Wert).asString
-            UserDef8.Text = value(DLM.FieldIDs.Benutz8Wert).asString
-            UserDef9.Text = value(DLM.FieldIDs.Benutz9Wert).asString
-            UserDef10.Text = value(DLM.FieldIDs.Benutz10Wert).asString
-            Titel.Text = value(DLM.FieldIDs.Titel).asString
-            Thema.Text = value(DLM.FieldIDs.Thema).asString
-            Autor.Text = value(DLM.FieldIDs.Autor).asString
-            Manager.Text = value(DLM.FieldIDs.Manager).asString
-            Firma.Text = value(DLM.FieldIDs.Firma).asString
+            UserDef1.Text = value(DLM.FieldIDs.num_Userdef1).asString
+            UserDef2.Text = value(DLM.FieldIDs.num_Userdef2).asString
+            UserDef3.Text = value(DLM.FieldIDs.num_Userdef3).asString
+            UserDef4.Text = value(DLM.FieldIDs.num_Userdef4).asString
+            UserDef5.Text = value(DLM.FieldIDs.num_Userdef5).asString
+            UserDef6.Text = value(DLM.FieldIDs.num_Userdef6).asString
+            UserDef7.Text = value(DLM.FieldIDs.num_Userdef7).asString
+            UserDef8.Text = value(DLM.FieldIDs.num_Userdef8).asString
+            UserDef9.Text = value(DLM.FieldIDs.num_Userdef9).asString
+            UserDef10.Text = value(DLM.FieldIDs.num_Userdef10).asString
+            Titel.Text = value(DLM.FieldIDs.num_Dokumententitel).asString
+            Thema.Text = value(DLM.FieldIDs.num_UrsprungStichwort).asString
+            Autor.Text = value(DLM.FieldIDs.num_Dokumentenverantwortlicher).asString
+            Manager.Text = value(DLM.FieldIDs.num_ReserviertFuer).asString
+            Firma.Text = value(DLM.FieldIDs.num_Zweck).asString
             Kategories.Text = value(DLM.FieldIDs.Kategorie).asString
             KategorieOldStyle.Text = value(DLM.FieldIDs.Kategorie).asString
-            Stichwoerter.Text = value(DLM.FieldIDs.Stichwoerter).asString
-            Anmerkungen.Text = value(DLM.FieldIDs.Anmerkungen).asString
-            ErstelltNameOriginal.Text = value(DLM.FieldIDs.ErstelltNameOriginal).asString
-            ErstelltDatumOriginal.Text = value(DLM.FieldIDs.ErstelltDatumOriginal).asString
-            cbAliasA.Text = value(DLM.FieldIDs.AliasA).asString
-            cbAliasB.Text = value(DLM.FieldIDs.AliasB).asString
-            cbAliasC.Text = value(DLM.FieldIDs.AliasC).asString
-            cbAliasD.Text = value(DLM.FieldIDs.AliasD).asString
-            cbAliasE.Text = value(DLM.FieldIDs.AliasE).asString
-            cbAliasF.Text = value(DLM.FieldIDs.AliasF).asString
-            cbAliasG.Text = value(DLM.FieldIDs.AliasG).asString
+            Stichwoerter.Text = value(DLM.FieldIDs.num_Stichwoerter).asString
+            Anmerkungen.Text = value(DLM.FieldIDs.num_Kommentare).asString
+            ErstelltNameOriginal.Text = value(DLM.FieldIDs.num_ErstelltVon).asString
+            ErstelltDatumOriginal.Text = value(DLM.FieldIDs.num_ErstellungsDatum).asString
+            cbAliasA.Text = value(DLM.FieldIDs.Dok_alias_A).asString
+            cbAliasB.Text = value(DLM.FieldIDs.Dok_alias_B).asString
+            cbAliasC.Text = value(DLM.FieldIDs.Dok_alias_C).asString
+            cbAliasD.Text = value(DLM.FieldIDs.Dok_alias_D).asString
+            cbAliasE.Text = value(DLM.FieldIDs.Dok_alias_E).asString
+            cbAliasF.Text = value(DLM.FieldIDs.Dok_alias_F).asString
+            cbAliasG.Text = value(DLM.FieldIDs.Dok_alias_G).asString
 
             'Wenn keine Aliase eingetragen sind, aus dem Dokument holen
             If cbAliasA.Text.Length + cbAliasB.Text.Length + cbAliasC.Text.Length + cbAliasD.Text.Length + cbAliasE.Text.Length + cbAliasF.Text.Length + cbAliasG.Text.Length = 0 Then
-                If value(DLM.FieldIDs.Aliase).isSet Then
+                If value(DLM.FieldIDs.Dok_alias_E).isSet Then
                     Dim aliase As String() = getAliase(value)
                     If Not aliase Is Nothing Then
                         ' getAliase must return at least seven entries, or this throws.
@@ -476,22 +476,22 @@ Partial Friend Class MetadatenForm
             End If
 
             'Rechte zum Kategorisieren
-            Dim grp As Configuration.UserGroup = CType(DB.Config.AsInteger(Configuration.ConfigItem.Benutzergruppe), Configuration.UserGroup)
+            Dim grp As Configuration.UserGroup = CType(DB.Config.AsInteger(Configuration.ConfigItem.UserGroup), Configuration.UserGroup)
             ' For Administrator and Pruefer, mayKat is set outright. For Anwender, it is only ever
             ' set to True, so an earlier True stays.
             If grp = Configuration.UserGroup.Administrator Then
                 value.mayKat = True
-            ElseIf grp = Configuration.UserGroup.Pruefer Then
-                Dim pp As Configuration.PrueferPermissions = CType(DB.Config.AsObject(Configuration.ConfigItem.PrueferRechte), Configuration.PrueferPermissions)
+            ElseIf grp = Configuration.UserGroup.Prueferberechtigte Then
+                Dim pp As Configuration.PrueferPermissions = CType(DB.Config.AsObject(Configuration.ConfigItem.PrueferPermissions), Configuration.PrueferPermissions)
                 value.mayKat = pp.MayKat
             ElseIf grp = Configuration.UserGroup.Anwender Then
-                Dim ap As Configuration.AnwenderPermissions = CType(DB.Config.AsObject(Configuration.ConfigItem.AnwenderRechte), Configuration.AnwenderPermissions)
+                Dim ap As Configuration.AnwenderPermissions = CType(DB.Config.AsObject(Configuration.ConfigItem.AnwenderPermissions), Configuration.AnwenderPermissions)
                 If ap.MayKat Then
                     If ap.MayKatAll Then
                         value.mayKat = True
                     ElseIf ap.MayKat Then
                         ' Option Compare Text makes this author comparison case-insensitive.
-                        If value(DLM.FieldIDs.Autor).asString = DB.GlobalDLM.UserName Then value.mayKat = True
+                        If value(DLM.FieldIDs.num_Dokumentenverantwortlicher).asString = DB.GlobalDLM.UserName Then value.mayKat = True
                     End If
                 End If
             End If

@@ -37,7 +37,7 @@ Friend Class PrueferForm
                     Dim teststring As String
 
                     For Each Item As String In DB.Config.LoadedUsers()
-                        If DB.Config.AsInteger(FastFinderCommons.Configuration.ConfigItem.Pruefer, Item) >= 2 Then
+                        If DB.Config.AsInteger(FastFinderCommons.Configuration.ConfigItem.UserGroup, Item) >= 2 Then
                             teststring = Item
 
                             'Teststring nur den reinen Namen ohne Domain, falls doch verwendet

@@ -44,7 +44,7 @@ Public Class AddToDBForm
         MI_SelectSubfolders.Text = trans.late(585, "Alle Dateien in Ordner und Unterordner...")
         Me.Text = trans.late(586, "Dateien zur Datenbank hinzufügen")
         LabelWatchFolder.Text = String.Format(trans.late(563, "Hinweis: Alle Dateien müssen unterhalb des " & _
-                "überwachten Verzeichnisses {0} liegen."), Config.AsString(ConfigItem.WatchFolder, Nothing))
+                "überwachten Verzeichnisses {0} liegen."), Config.AsString(ConfigItem.WatchedFolderList, Nothing))
         PageSelectFiles.ToolTipText = trans.late(578, "Welche Dateien sollen hinzugefügt werden?")
         PageProgress.ToolTipText = trans.late(580, "Die ausgewählten Dateien werden nun zur Datenbank hinzugefügt.")
         PageSuccess.ToolTipText = trans.late(582, "Der Vorgang ist abgeschlossen.")
@@ -116,7 +116,7 @@ Public Class AddToDBForm
 
         AddToDBForm_Load()
         Config.Load("")
-        Dim ConfId1 As String = Config.AsString(ConfigItem.WatchFolder, Nothing)
+        Dim ConfId1 As String = Config.AsString(ConfigItem.WatchedFolderList, Nothing)
         ' Both arrays start as the same split, so they have equal length. Each replaceFolders(i)
         ' then holds the other spelling (UNC or drive letter) of watchedFolders(i). When no mapped
         ' drive matches, the entry stays equal to itself.
@@ -214,7 +214,7 @@ Public Class AddToDBForm
                     For Each s As String In .FileNames
                         ' Only the first outside file asks for target and method. Cancel stops at
                         ' that file, and files added before it stay selected.
-                        If Not isWatched(s, Config.AsString(ConfigItem.WatchFolder, Nothing)) Then
+                        If Not isWatched(s, Config.AsString(ConfigItem.WatchedFolderList, Nothing)) Then
                             If TargetPathForImport Is Nothing Then
                                 If Not AskForImportPathAndMethod(TargetPathForImport, ImportMethod) Then Exit For
                             End If
@@ -254,7 +254,7 @@ Public Class AddToDBForm
                 SelectionLastRefresh = Now
                 Dim FoldersSelected As String
                 FoldersSelected = FFPrepMain.FolderBrowserDialog.SelectedPath
-                If Not isWatched(FoldersSelected, Config.AsString(ConfigItem.WatchFolder, Nothing)) Then
+                If Not isWatched(FoldersSelected, Config.AsString(ConfigItem.WatchedFolderList, Nothing)) Then
                     If Not AskForImportPathAndMethod(TargetPathForImport, ImportMethod) Then Return
                 End If
                 AddFolderToSelection(FoldersSelected, IncludeSubFolders, TargetPathForImport, ImportMethod)
@@ -316,9 +316,9 @@ Public Class AddToDBForm
             Case "par", "psm", "pwd", "asm", "dft"
                 Return True
             Case Else
-                If (config.AsBoolean(ConfigItem.Office, Nothing) And config.AsString(ConfigItem.OfficeExtensions, Nothing).ToLower.Contains(ext)) _
-                      Or (config.AsBoolean(ConfigItem.Graph, Nothing) And config.AsString(ConfigItem.GraphExtensions, Nothing).ToLower.Contains(ext)) _
-                      Or (config.AsBoolean(ConfigItem.PDF, Nothing) And config.AsString(ConfigItem.PDFExtensions, Nothing).ToLower.Contains(ext)) _
+                If (config.AsBoolean(ConfigItem.DoSearchDocs, Nothing) And config.AsString(ConfigItem.OfficeExtensions, Nothing).ToLower.Contains(ext)) _
+                      Or (config.AsBoolean(ConfigItem.DoSearchImages, Nothing) And config.AsString(ConfigItem.GraphExtensions, Nothing).ToLower.Contains(ext)) _
+                      Or (config.AsBoolean(ConfigItem.DoSearchOthers, Nothing) And config.AsString(ConfigItem.PDFExtensions, Nothing).ToLower.Contains(ext)) _
                 Then Return True
                 Return False
         End Select
@@ -388,7 +388,7 @@ Public Class AddToDBForm
                 Else
                     SelectedFilesErrorList.Add(New FileError(PathAndName, trans.late(593, "Datei existiert nicht")))
                 End If
-            ElseIf Not isWatched(PathAndName, Config.AsString(ConfigItem.WatchFolder, Nothing)) Then
+            ElseIf Not isWatched(PathAndName, Config.AsString(ConfigItem.WatchedFolderList, Nothing)) Then
                 If TargetPathForImport Is Nothing Then
                     SelectedFilesErrorList.Add(New FileError(PathAndName, trans.late(594, "Datei ist außerhalb des überwachten Verzeichnis")))
                 Else
@@ -574,7 +574,7 @@ Public Class AddToDBForm
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(8), IO.Path.GetExtension(BaseFileName).ToLower())
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(9), filename)
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(10), dlm.Checksum(filename))
-                Dim ebenen() As String = getEbenenUnderWatchFolder(filename, Config.AsString(ConfigItem.WatchFolder, Nothing))
+                Dim ebenen() As String = getEbenenUnderWatchFolder(filename, Config.AsString(ConfigItem.WatchedFolderList, Nothing))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(57), ebenen(0))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(58), ebenen(1))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(59), ebenen(2))
@@ -986,7 +986,7 @@ Public Class AddToDBForm
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(2), IO.Path.GetFileNameWithoutExtension(filename))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(9), filename)
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(10), dlm.Checksum(filename))
-                Dim ebenen() As String = getEbenenUnderWatchFolder(filename, Config.AsString(ConfigItem.WatchFolder, Nothing))
+                Dim ebenen() As String = getEbenenUnderWatchFolder(filename, Config.AsString(ConfigItem.WatchedFolderList, Nothing))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(57), ebenen(0))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(58), ebenen(1))
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(59), ebenen(2))
@@ -1006,8 +1006,8 @@ Public Class AddToDBForm
                             _dlm.SQLParam(dlm.Tables(0), dbf.Name, "")
                         ElseIf dbf.SqlDBType = SqlDbType.DateTime Then
                             Dim dt As DateTime = Now
-                            If dbf.FieldID = DLM.FieldIDs.AngelegtAm Then dt = fi.CreationTime
-                            If dbf.FieldID = DLM.FieldIDs.GeaendertAm Then dt = fi.LastWriteTime
+                            If dbf.FieldID = DLM.FieldIDs.CreationDate Then dt = fi.CreationTime
+                            If dbf.FieldID = DLM.FieldIDs.LastSaveDate Then dt = fi.LastWriteTime
                             _dlm.SQLParam(dlm.Tables(0), dbf.Name, dt)
                         ElseIf dbf.SqlDBType = SqlDbType.Int Then
                             _dlm.SQLParam(dlm.Tables(0), dbf.Name, 0)

@@ -45,13 +45,13 @@ Partial Public Class ConfigForm
             SetDefaultUserItem(.Items.Add(""), UserGroup.Anwender)
             SetDefaultUserItem(.Items.Add(""), UserGroup.Prueferberechtigte)
             SetDefaultUserItem(.Items.Add(""), UserGroup.Betrachter)
-            SetDefaultUserItem(.Items.Add(""), UserGroup.Unbekannt)
+            SetDefaultUserItem(.Items.Add(""), UserGroup.Administrator)
 
             ' The loop runs over a copy of the loaded names. Entries with an empty name, or with
             ' no KI_UserGroup set, get no row.
             For Each UserName As String In New ArrayList(TempConfig.LoadedUsers())
                 If UserName <> "" Then
-                    If TempConfig.IsSet(ConfigItem.KI_UserGroup, UserName) Then
+                    If TempConfig.IsSet(ConfigItem.UserGroup, UserName) Then
                         SetUserItem(.Items.Add(""), UserName)
                     End If
                 End If
@@ -106,16 +106,16 @@ Partial Public Class ConfigForm
         AssignStringList(gbKategorieList, ConfigItem.KategorieListe, trans.late(495, "Liste der ") & TempConfig.UserFriendlyName(DLM.FieldIDs.CategoryList))
         AssignStringList(gbWatchFolder, ConfigItem.WatchedFolderList, trans.late(500, "Überwachte Verzeichnisse"), True)
 
-        AssignTextBox(TBLizenzpfad, ConfigItem.LizenzPfad)
+        AssignTextBox(TBLizenzpfad, ConfigItem.LicenceLocation)
 
-        AssignCheckBox(cbDraftAutomatischAktualisieren, ConfigItem.KI_UseDrafts)
-        AssignCheckBox(cbAuchSEStatiSetzen, ConfigItem.KI_UseSEStati)
-        AssignCheckBox(cbPflichtfeld, ConfigItem.KI_MandatoryFields)
+        AssignCheckBox(cbDraftAutomatischAktualisieren, ConfigItem.AutoUpdateDWG)
+        AssignCheckBox(cbAuchSEStatiSetzen, ConfigItem.SevollerSchutz)
+        AssignCheckBox(cbPflichtfeld, ConfigItem.Pflichtfelder)
 
         AssignCheckBox(cbDateinamenAssiUeberAlleTypen, ConfigItem.KI_DateinamenAssistentUeberAlleTabellenRegeln)
         AssignCheckBox(cbDateinamenAssiUeberSondertabellen, ConfigItem.KI_DateinamenAssistentUeberAlleSondertabellenRegeln)
 
-        AssignCheckBox(cbUseDateinamenAssi, ConfigItem.KI_UseDateinamenAssi)
+        AssignCheckBox(cbUseDateinamenAssi, ConfigItem.EasyDateiName)
 
         AssignCheckBox(cbUseSSL, ConfigItem.UseSSL)
         AssignTextBox(EmailAbsender, ConfigItem.EmailAbsender)
@@ -123,23 +123,23 @@ Partial Public Class ConfigForm
         AssignTextBox(smtpUser, ConfigItem.smtpUser)
         AssignTextBox(smtpPasswort, ConfigItem.smtpPasswort)
 
-        AssignTextBox(tbRevBaseIndex, ConfigItem.KI_RevBaseIndex)
-        AssignTextBox(tbRevTrennZchn, ConfigItem.KI_RevTrennZchn)
-        AssignCheckBox(cbNeueRevision, ConfigItem.KI_NewRevFromOldRev)
-        AssignCheckBox(cbAssiForName, ConfigItem.KI_AssiForName)
-        AssignCheckBox(cbUseBenRev, ConfigItem.KI_UseBenName)
-        AssignTextBox(tbRevBezPrefix, ConfigItem.KI_RevBezPrefix)
-        AssignTextBox(tbRevBezPostfix, ConfigItem.KI_RevBezPostfix)
-        AssignTextBox(tbRevDatumPrefix, ConfigItem.KI_RevDatumPrefix)
-        AssignTextBox(tbRevDatumPostfix, ConfigItem.KI_RevDatumPostfix)
-        AssignTextBox(tbRevNamePrefix, ConfigItem.KI_RevNamePrefix)
-        AssignTextBox(tbRevNamePostfix, ConfigItem.KI_RevNamePostfix)
-        AssignTextBox(tbRevTextPrefix, ConfigItem.KI_RevTextPrefix)
-        AssignTextBox(tbRevTextPostfix, ConfigItem.KI_RevTextPostfix)
+        AssignTextBox(tbRevBaseIndex, ConfigItem.TextDerRevision)
+        AssignTextBox(tbRevTrennZchn, ConfigItem.SERevDelim)
+        AssignCheckBox(cbNeueRevision, ConfigItem.FreigabeVorRevision)
+        AssignCheckBox(cbAssiForName, ConfigItem.RevAutoNeueDatei)
+        AssignCheckBox(cbUseBenRev, ConfigItem.SyncRevision)
+        AssignTextBox(tbRevBezPrefix, ConfigItem.RevBezPrefix)
+        AssignTextBox(tbRevBezPostfix, ConfigItem.RevBezSuffix)
+        AssignTextBox(tbRevDatumPrefix, ConfigItem.RevDateFormat1Prefix)
+        AssignTextBox(tbRevDatumPostfix, ConfigItem.RevDateFormat1Suffix)
+        AssignTextBox(tbRevNamePrefix, ConfigItem.RevisionvonPrefix)
+        AssignTextBox(tbRevNamePostfix, ConfigItem.RevisionvonSuffix)
+        AssignTextBox(tbRevTextPrefix, ConfigItem.RevDescPrefix)
+        AssignTextBox(tbRevTextPostfix, ConfigItem.RevDescSuffix)
 
         ' Only the Long counters get a raised Maximum. This value must fit the range the control
         ' already has, or setting Value throws.
-        AssignNumericalUpDown(NUPDTextLength, ConfigItem.KI_TextLength)
+        AssignNumericalUpDown(NUPDTextLength, ConfigItem.RevDescMaxCount)
         ' Each button checks itself only if the stored integer equals its value. A stored value
         ' matching no button leaves the whole group unchecked.
         AssignRadioButton(rbOlderRevisionsHide, ConfigItem.KI_DraftUseSE, 0)
@@ -182,11 +182,11 @@ Partial Public Class ConfigForm
                 Try
                     For Each UserName As String In UpdateDatabaseUsers
                         Dim DBUser As String = Environment.UserDomainName
-                        If TempConfig.IsSet(ConfigItem.KI_UserGroup, UserName) Then
+                        If TempConfig.IsSet(ConfigItem.UserGroup, UserName) Then
                             ' The stored group is narrowed to Byte before the enum cast. A value
                             ' outside 0..255 throws OverflowException and is reported by the Catch
                             ' below.
-                            UpdateDBUser(UserName, CType(CByte(TempConfig.AsInteger(ConfigItem.KI_UserGroup, UserName)), UserGroup))
+                            UpdateDBUser(UserName, CType(CByte(TempConfig.AsInteger(ConfigItem.UserGroup, UserName)), UserGroup))
                         Else
                             RemoveDBUser(UserName)
                         End If
@@ -510,7 +510,7 @@ Partial Public Class ConfigForm
 
 #Region "Functions that deal with user specific settigs"
     Private Sub SetUserItem(ByVal Item As ListViewItem, ByVal UserName As String)
-        Dim Group As UserGroup = CByte(TempConfig.AsInteger(ConfigItem.KI_UserGroup, UserName))
+        Dim Group As UserGroup = CByte(TempConfig.AsInteger(ConfigItem.UserGroup, UserName))
         Item.SubItems.Clear()
         Item.Text = UserName
         Item.SubItems.Add(TempConfig.UserGroupDescription(Group))

@@ -36,7 +36,7 @@ Partial Public Class ConfigForm
                 tbEMail.Text = email
                 tbEMail.Enabled = True
                 cbSprache.SelectedItem = TempConfig.AsString(Configuration.ConfigItem.Language, username)
-                Dim Alias0 = TempConfig.AsString(Configuration.ConfigItem.Alias, username)
+                Dim Alias0 = TempConfig.AsString(Configuration.ConfigItem.UserAlias, username)
                 tbAlias.Text = Alias0
                 tbAlias.Enabled = True
                 BtnEntfernen.Enabled = True
@@ -260,14 +260,14 @@ Partial Public Class ConfigForm
             Case Configuration.UserGroup.Anwender
                 ci = Configuration.ConfigItem.AnwenderPermissions
                 SetAnwenderPermissions()
-            Case Configuration.UserGroup.Prüfer
+            Case Configuration.UserGroup.Prueferberechtigte
                 ci = Configuration.ConfigItem.PrueferPermissions
                 SetPrueferPermissions()
-            Case Configuration.UserGroup.Viewer
+            Case Configuration.UserGroup.Betrachter
                 ci = Configuration.ConfigItem.ViewerPermissions
                 SetViewerPermissions()
             ' Admin has no permission record, so ci stays Nothing and nothing is stored.
-            Case Configuration.UserGroup.Admin : ci = Nothing
+            Case Configuration.UserGroup.Administrator : ci = Nothing
         End Select
         If Not ci = Nothing Then
             ' only checking if state was actually changed
@@ -495,7 +495,7 @@ Partial Public Class ConfigForm
             Dim username = tbUsername.Text
             ' A group row has an empty name and no alias, so changes there are dropped.
             If username.Length > 0 Then
-                TempConfig.AsString(Configuration.ConfigItem.Alias, username) = tbAlias.Text
+                TempConfig.AsString(Configuration.ConfigItem.UserAlias, username) = tbAlias.Text
             Else
                 '!!!no Permission record currently corresponding to selected user-grp
             End If
@@ -599,7 +599,7 @@ Partial Public Class ConfigForm
                         Dim allCFGitems As Configuration.ConfigItem() = CType([Enum].GetValues(GetType(Configuration.ConfigItem)), Configuration.ConfigItem())
                         For z = 0 To allCFGitems.Length - 1
                             If TempConfig.IsSet(allCFGitems(z), username_srce) Then
-                                If Not (allCFGitems(z) = Configuration.ConfigItem.EMail) And Not (allCFGitems(z) = Configuration.ConfigItem.Alias) And Not (allCFGitems(z) = Configuration.ConfigItem.Password) Then
+                                If Not (allCFGitems(z) = Configuration.ConfigItem.EMail) And Not (allCFGitems(z) = Configuration.ConfigItem.UserAlias) And Not (allCFGitems(z) = Configuration.ConfigItem.Password) Then
                                     TempConfig.AsObject(allCFGitems(z), username) = TempConfig.AsObject(allCFGitems(z), username_srce)
                                 End If
                             End If

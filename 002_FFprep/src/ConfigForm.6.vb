@@ -332,7 +332,7 @@ Partial Public Class ConfigForm
     ''' hidden.
     ''' </summary>
     Private Sub ZeigeLfdNr()
-        If TempConfig.AsInteger(ConfigItem.Typ, Nothing) = 3 Then
+        If TempConfig.AsInteger(ConfigItem.KI_DruckMitKriterium, Nothing) = 3 Then
             If TempConfig.AsBoolean(ConfigItem.DocMgmtAdapter, Nothing) Then
                 If TempConfig.AsBoolean(ConfigItem.ProEdition, Nothing) Then
                     gpLfdNrnProErweiterung.Visible = False

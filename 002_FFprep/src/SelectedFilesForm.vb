@@ -27,7 +27,7 @@ Public Class SelectedFilesForm
         Dim Path As String = Filename
         ' An empty result matches every path through StartsWith, and Substring(0) then leaves the
         ' full path shown.
-        Dim watchFolder As String = getWatchFolderOf(Path, conf.AsString(FastFinderCommons.Configuration.ConfigItem.FFPrepWatchFolder, Nothing))
+        Dim watchFolder As String = getWatchFolderOf(Path, conf.AsString(FastFinderCommons.Configuration.ConfigItem.WatchedFolderList, Nothing))
         If Path.StartsWith(watchFolder) Then
           Path = Path.Substring(watchFolder.Length)
         End If

@@ -125,7 +125,7 @@ Public Class StringListEditControl
                 Select Case CType(Me.Tag, FastFinderCommons.Configuration.ConfigItem)
                     Case FastFinderCommons.Configuration.ConfigItem.DBAlias
                         .FileName = config.UserFriendlyName(FastFinderCommons.DLM.FieldIDs.txt) + ".txt"
-                    Case FastFinderCommons.Configuration.ConfigItem.WatchDirs
+                    Case FastFinderCommons.Configuration.ConfigItem.WatchedFolderList
                         .FileName = trans.late(500, "Überwachte Verzeichnisse")
                     Case FastFinderCommons.Configuration.ConfigItem.DumpExtension
                         .FileName = config.UserFriendlyName(FastFinderCommons.DLM.FieldIDs.FileExt) + ".txt"
@@ -167,7 +167,7 @@ Public Class StringListEditControl
             Select Case CType(Me.Tag, FastFinderCommons.Configuration.ConfigItem)
                 Case FastFinderCommons.Configuration.ConfigItem.DBAlias
                     .FileName = config.UserFriendlyName(FastFinderCommons.DLM.FieldIDs.txt) + ".txt"
-                Case FastFinderCommons.Configuration.ConfigItem.WatchDirs
+                Case FastFinderCommons.Configuration.ConfigItem.WatchedFolderList
                     .FileName = trans.late(500, "Überwachte Verzeichnisse")
                 Case FastFinderCommons.Configuration.ConfigItem.DumpExtension
                     .FileName = config.UserFriendlyName(FastFinderCommons.DLM.FieldIDs.FileExt) + ".txt"

@@ -60,7 +60,7 @@ Module FFSyncMain
             errorList = New List(Of FileError)
             removeFromDB()
             ' Without a watched folder nothing is scanned and only the error is recorded.
-            If Not (isWatched(WatchFolder, config.AsString(ConfigItem.WatchedFolderWordProcessor))) Then
+            If Not (isWatched(WatchFolder, config.AsString(ConfigItem.WatchedFolderList))) Then
                 errorList.Add(New FileError("", "kein überwachtes Verzeichnis angegeben"))
             Else
                 Dim sFiles As List(Of String) = addFolderFilesToSelectionList(WatchFolder, True)
@@ -249,11 +249,11 @@ Module FFSyncMain
                 ' The extension without its dot is matched with Contains, so "doc" also matches a
                 ' list entry "docx"; every list is read because And and Or do not short-circuit.
                 If (config.AsBoolean(ConfigItem.DoSearchImages) And _
-                    config.AsString(ConfigItem.SearchImages).ToLower.Contains(tmp)) Or _
+                    config.AsString(ConfigItem.GraphExtensions).ToLower.Contains(tmp)) Or _
                    (config.AsBoolean(ConfigItem.DoSearchDocs) And _
-                    config.AsString(ConfigItem.SearchDocs).ToLower.Contains(tmp)) Or _
+                    config.AsString(ConfigItem.OfficeExtensions).ToLower.Contains(tmp)) Or _
                    (config.AsBoolean(ConfigItem.DoSearchOthers) And _
-                    config.AsString(ConfigItem.SearchOthers).ToLower.Contains(tmp)) Then
+                    config.AsString(ConfigItem.PDFExtensions).ToLower.Contains(tmp)) Then
                     Return True
                 Else
                     Return False
@@ -305,7 +305,7 @@ Module FFSyncMain
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.PathAndName), FileFromList)
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Checksum), Checksum(FileFromList))
                 Dim Ebenen() As String = getEbenenUnderWatchFolder(FileFromList, _
-                                                                   config.AsString(ConfigItem.WatchedFolderWordProcessor))
+                                                                   config.AsString(ConfigItem.WatchedFolderList))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level0), Ebenen(0))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level1), Ebenen(1))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level2), Ebenen(2))
@@ -443,26 +443,26 @@ Module FFSyncMain
                 Dim specialPropSet As String = CType(fieldId, String)
                 ' For these fixed columns the name of the custom property to read comes from the
                 ' configuration; any other field ID is used as the property name itself.
-                If specialPropSet.Equals(DFN(FieldIDs.SummaryDocStatus)) Then
-                    specialPropSet = config.AsString(ConfigItem.SummaryStatus)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Summary1)) Then
-                    specialPropSet = config.AsString(ConfigItem.Summary1)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Summary2)) Then
-                    specialPropSet = config.AsString(ConfigItem.Summary2)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Summary3)) Then
-                    specialPropSet = config.AsString(ConfigItem.Summary3)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Summary4)) Then
-                    specialPropSet = config.AsString(ConfigItem.Summary4)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Number1)) Then
-                    specialPropSet = config.AsString(ConfigItem.Number1)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Number2)) Then
-                    specialPropSet = config.AsString(ConfigItem.Number2)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Date1)) Then
-                    specialPropSet = config.AsString(ConfigItem.Date1)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.Date2)) Then
-                    specialPropSet = config.AsString(ConfigItem.Date2)
-                ElseIf specialPropSet.Equals(DFN(FieldIDs.OK)) Then
-                    specialPropSet = config.AsString(ConfigItem.OkFlag)
+                If specialPropSet.Equals(DFN(FieldIDs.BriefDokArt)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLBriefDokArt)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Ersteller)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLErsteller)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.GeaendertVon)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLAenderer)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Freigabestatus)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLFreigabestatus)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Themengebiet)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLThemengebiet)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Projektnummer)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLProjektnummer)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Projektname)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLProjektname)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Gruppe)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLGruppe)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Kunde)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLKunde)
+                ElseIf specialPropSet.Equals(DFN(FieldIDs.Kategorie)) Then
+                    specialPropSet = config.AsString(ConfigItem.SQLKategorie)
                 End If
                 If CustomProperties.ContainsKey(specialPropSet) Then
                     Dim p As SEFileProperty = CustomProperties(specialPropSet)
@@ -668,7 +668,7 @@ Module FFSyncMain
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.PathAndName), fn)
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Checksum), Checksum(fn))
                 Dim Ebenen() As String = getEbenenUnderWatchFolder(fn, _
-                                                                   config.AsString(ConfigItem.WatchedFolderWordProcessor))
+                                                                   config.AsString(ConfigItem.WatchedFolderList))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level0), Ebenen(0))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level1), Ebenen(1))
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Level2), Ebenen(2))
@@ -822,7 +822,7 @@ Module FFSyncMain
         ''' lies under none of them; the configuration is read on every call.
         ''' </summary>
         Public Shared Function getWatchedPathAndName(ByVal PathToCheck As String) As String
-            Dim configWatchFolder As String = FFSyncMain.config.AsString(ConfigItem.WatchedFolderWordProcessor)
+            Dim configWatchFolder As String = FFSyncMain.config.AsString(ConfigItem.WatchedFolderList)
             Dim directories() As String = configWatchFolder.Split(";"c)
             For Each d As String In directories
                 Dim newFileNameInUNC As String = Nothing
