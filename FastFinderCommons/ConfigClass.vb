@@ -138,6 +138,7 @@ Partial Public Module Configuration
                 Case ConfigItem.DateinamenSpalten : Return New DNColumnConfig() {}
                 Case ConfigItem.Kategorien, ConfigItem.Stichwoerter : Return New String() {}
                 Case ConfigItem.ADOMaxVerzoegerungDokW : Return 5
+                Case ConfigItem.LfdNr To ConfigItem.LfdNrPwd : Return 0L
                 Case Else : Return ""
             End Select
         End Function

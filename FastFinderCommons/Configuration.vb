@@ -30,7 +30,8 @@ Partial Public Module Configuration
     ''' <summary>The SQL Server of the last session; this machine's name when none was stored.</summary>
     Public Property SQLServerNameOfRegistry As String
         Get
-            Return If(GetRegistryValue("SQLServer"), Environment.MachineName)
+            Dim s As String = GetRegistryValue("SQLServer")
+            Return If(String.IsNullOrEmpty(s), Environment.MachineName, s)
         End Get
         Set(ByVal value As String)
             SetRegistryValue("SQLServer", value)
