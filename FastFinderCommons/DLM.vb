@@ -127,9 +127,10 @@ Partial Public Class DLM
             SE(FieldIDs.Projekt, nv, SEPropertySetNameIds.ProjectInformation, "Project Name"),
             SE(FieldIDs.Material, nv, SEPropertySetNameIds.MechanicalModeling, "Material"),
             SE(FieldIDs.Gewicht, SqlDbType.Float, SEPropertySetNameIds.Custom, "DLM_Gewicht")}
-        For Each fid As FieldIDs In New FieldIDs() {FieldIDs.ANr, FieldIDs.RevText, FieldIDs.RevisionVon, FieldIDs.ErstelltVon, FieldIDs.geprueftvon, FieldIDs.Statusnummer}
+        For Each fid As FieldIDs In New FieldIDs() {FieldIDs.ANr, FieldIDs.RevText, FieldIDs.RevisionVon, FieldIDs.ErstelltVon, FieldIDs.geprueftvon, FieldIDs.Statusnummer, FieldIDs.Prüfbemerkung}
             docs.Add(SE(fid, nv, SEPropertySetNameIds.Custom, DFN(fid)))
         Next
+        docs.Add(SE(FieldIDs.Statusmerkmale, SqlDbType.Int, SEPropertySetNameIds.Custom, DFN(FieldIDs.Statusmerkmale)))
         For Each fid As FieldIDs In New FieldIDs() {FieldIDs.RevDatum, FieldIDs.ErstelltAm, FieldIDs.GeprueftAm}
             docs.Add(SE(fid, SqlDbType.DateTime, SEPropertySetNameIds.Custom, DFN(fid)))
         Next

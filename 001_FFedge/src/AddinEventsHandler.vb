@@ -991,9 +991,9 @@ Public Class AddinEventsHandler
 
         myProcess.StartInfo.UseShellExecute = True
         myProcess.StartInfo.RedirectStandardOutput = False
-        ' The path is wrapped in quotes so that it reaches the shell as one file name. A failed
-        ' start is ignored.
-        myProcess.StartInfo.FileName = """" & Config.AsString(FastFinderCommons.Configuration.ConfigItem.AppPfadFFviewer, Nothing) & """" 'wg hochkommata im Pfad...
+        ' The path goes unquoted: the runtime hands it on as one file name (a quoted one is not
+        ' found under Mono). A failed start is ignored.
+        myProcess.StartInfo.FileName = Config.AsString(FastFinderCommons.Configuration.ConfigItem.AppPfadFFviewer, Nothing)
         Try
             myProcess.Start()
             SetForegroundWindow(myProcess.MainWindowHandle) 'bringt den Prozess in den Vordergrund

@@ -1,7 +1,7 @@
 Option Compare Text
 ''' <summary>
 ''' Dateiname und Vorlage eines neuen Teils, das in der aktiven Baugruppe (in place) entsteht: der
-''' Name wie beim Reservieren eines ".par", der Ordner der der Baugruppe.
+''' Name wie beim Reservieren eines ".par", im Ordner der Baugruppe.
 ''' </summary>
 Friend Class CreateInPlacePartForm
     Inherits CopyFilenameForm
@@ -31,6 +31,8 @@ Friend Class CreateInPlacePartForm
         Set(ByVal Value As FFDocument)
             DialogResult = Windows.Forms.DialogResult.OK
             Extension = ".par"
+            ' Ohne Dateinamen-Assistent bleibt nur die Erweiterung: wie bei einem neuen Dokument "neu.par".
+            If tbFilename.Text = ".par" Then tbFilename.Text = "neu.par"
             If Value.isSaved Then
                 OriginalFolder = Value.getPath
                 myPathAndName = Value.getPath & "\" & tbFilename.Text

@@ -42,11 +42,11 @@ Friend Class FileForm
         ResumeLayout(False)
     End Sub
 
-    ''' <summary>Folder and file name joined with "\"; setting splits at the last "\" or "/".</summary>
+    ''' <summary>Folder and file name joined with the system's separator; setting splits at the last "\" or "/".</summary>
     Friend Property myPathAndName As String
         Get
             If tbOrdner.Text.Length = 0 Then Return tbFilename.Text
-            Return tbOrdner.Text.TrimEnd("\"c, "/"c) & "\" & tbFilename.Text
+            Return IO.Path.Combine(tbOrdner.Text.TrimEnd("\"c, "/"c), tbFilename.Text)
         End Get
         Set(ByVal value As String)
             If value Is Nothing Then value = ""

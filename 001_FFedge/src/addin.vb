@@ -501,7 +501,7 @@ Public Class Addin
          If seApp IsNot Nothing Then
             ' ReleaseComObject returns the remaining reference count of the wrapper, so the loop
             ' ends once it reaches zero.
-            While Marshal.ReleaseComObject(seApp) > 0
+            While Marshal.IsComObject(seApp) AndAlso Marshal.ReleaseComObject(seApp) > 0
                ' Do nothing; the ReleaseComObject() call will decrement the reference
                ' count on the COM object and release it once the count reaches zero.
                '
@@ -543,7 +543,7 @@ Public Class Addin
             Next
          End If
          ' Doc and SEdraftDoc share this wrapper, so neither may be used after this release.
-         Runtime.InteropServices.Marshal.ReleaseComObject(theDocument)
+         If Marshal.IsComObject(theDocument) Then Marshal.ReleaseComObject(theDocument)
          GC.Collect()
          GC.WaitForPendingFinalizers()
       End If

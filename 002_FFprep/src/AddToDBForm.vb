@@ -114,8 +114,9 @@ Public Class AddToDBForm
         Me._dlm = pdlm
         Me.trans = FFprep.FFPrepMain.trans
 
-        AddToDBForm_Load()
+        ' The configuration is loaded first, because the load step shows the watched folder.
         Config.Load("")
+        AddToDBForm_Load()
         Dim ConfId1 As String = Config.AsString(ConfigItem.WatchedFolderList, Nothing)
         ' Both arrays start as the same split, so they have equal length. Each replaceFolders(i)
         ' then holds the other spelling (UNC or drive letter) of watchedFolders(i). When no mapped
@@ -332,7 +333,7 @@ Public Class AddToDBForm
         Dim dirInfo As IO.DirectoryInfo = New IO.DirectoryInfo(Path)
         For Each f As IO.FileInfo In dirInfo.GetFiles()
             ' Only the bare name is passed, because IsFileToAdd tests the leading "~" on the name.
-            If IsFileToAdd(f.Name, Config) Then AddToSelection(Path & "\" & f.Name, TargetPathForImport, ImportMethod)
+            If IsFileToAdd(f.Name, Config) Then AddToSelection(IO.Path.Combine(Path, f.Name), TargetPathForImport, ImportMethod)
         Next
         Application.DoEvents()
         If CancelPressed Then
@@ -1134,7 +1135,7 @@ Public Class AddToDBForm
                 End If
             End If
         Next
-        If sInRest.StartsWith("\") Then sInRest = sInRest.Substring(1)
+        If sInRest.StartsWith(IO.Path.DirectorySeparatorChar) Then sInRest = sInRest.Substring(1)
         sInRest = IO.Path.GetDirectoryName(sInRest)
         Dim returnString(4) As String
         returnString(0) = ""
@@ -1142,7 +1143,7 @@ Public Class AddToDBForm
         returnString(2) = ""
         returnString(3) = ""
         returnString(4) = ""
-        Dim s() As String = sInRest.Split("\"c)
+        Dim s() As String = sInRest.Split(IO.Path.DirectorySeparatorChar)
         Dim ende As Integer = s.Length - 1
         If ende > 4 Then ende = 4
         For index As Integer = 0 To ende

@@ -47,8 +47,9 @@ Partial Public Class ConfigForm
         BtnOK.Enabled = True
     End Sub
     Private Sub TempConfig_ValueChangedEx(ByVal Sender As ConfigClass, ByVal which As ConfigItem, ByVal UserName As String, ByVal NewValue As Object) Handles TempConfig.ValueChangedEx
-        ' The user is recorded here, but the column renaming below does not depend on this.
-        If which = ConfigItem.ModifiedFieldNames Then
+        ' A user whose group was set or removed gets the database user and role update on OK; the
+        ' column renaming below does not depend on this.
+        If which = ConfigItem.UserGroup Then
             If Not UpdateDatabaseUsers.Contains(UserName) Then
                 UpdateDatabaseUsers.Add(UserName)
             End If

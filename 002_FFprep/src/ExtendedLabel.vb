@@ -104,7 +104,8 @@ Public Class ExtendedLabel
     Protected Overrides Sub OnTextAlignChanged(ByVal e As EventArgs)
         ' The vertical part of TextAlign sets LineAlignment and the horizontal part sets
         ' Alignment. For example, BottomRight gives Far and Far, and MiddleLeft gives Center and
-        ' Near.
+        ' Near. Mono's Label constructor sets TextAlign already, before Sub New has made the format.
+        If StringFormat Is Nothing Then StringFormat = New StringFormat(System.Drawing.StringFormat.GenericDefault)
         Select Case (TextAlign)
             Case Drawing.ContentAlignment.BottomCenter, _
                  Drawing.ContentAlignment.BottomLeft, _

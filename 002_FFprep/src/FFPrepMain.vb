@@ -99,7 +99,9 @@ Public Class FFPrepMain
         Me.Cursor = Cursors.Default
         Dim IsAdmin As Boolean = False
         If Not theDLM Is Nothing Then
-            If Not theDLM.ServerName Is Nothing Then TextBoxServer.Text = theDLM.ServerName
+            ' The configuration (ConfigClass.Load) is read from the server kept in the registry, so
+            ' the name is kept there as soon as the connection stands.
+            If Not theDLM.ServerName Is Nothing Then TextBoxServer.Text = theDLM.ServerName : Configuration.SQLServerNameOfRegistry = theDLM.ServerName
             If theDLM.IsSysAdmin Then IsAdmin = theDLM.IsSysAdmin
         End If
 
@@ -109,7 +111,7 @@ Public Class FFPrepMain
         ' need an existing database, sysadmin rights and a DLM.
         ButtonConfigure.Enabled = Not CBool(ButtonCreateDelete.Tag) And IsAdmin And Not theDLM Is Nothing
         ' This keeps the value UpdateCreateDeleteButtonText just set, so the tasks stay off until
-        ' the configuration holds a non-empty KategorienExportPath.
+        ' the configuration holds a watched folder.
         GroupBoxTasks.Enabled = GroupBoxTasks.Enabled And Not CBool(ButtonCreateDelete.Tag) And Not theDLM Is Nothing
         GroupBoxExtras.Enabled = Not CBool(ButtonCreateDelete.Tag) And IsAdmin And Not theDLM Is Nothing
     End Sub
@@ -193,7 +195,7 @@ Public Class FFPrepMain
                 ButtonCreateDelete.Text = trans.late(416, "Entfernen")
                 ButtonCreateDelete.Tag = False
 
-                If C.AsString(Configuration.KategorienExportPath, Nothing).Length > 0 Then
+                If C.AsString(Configuration.ConfigItem.WatchedFolderList, Nothing).Length > 0 Then
                     GroupBoxTasks.Enabled = True
                 End If
             Else
@@ -910,11 +912,11 @@ Public Class FFPrepMain
             qp &= ", @" & DLM.HauptwertDescrColumn(hw)
         Next
 
-        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.Hauptgruppe), intKatA)
-        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.Warengruppe), intKatB)
-        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.Familie), intKatC)
-        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.Bauteil), intKatD)
-        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.Variante), intKatE)
+        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.KatA), intKatA)
+        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.KatB), intKatB)
+        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.KatC), intKatC)
+        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.KatD), intKatD)
+        theDLM.SQLParam(KatTable(KatGruppe), DLM.KategorieColumn(DLM.Kategorie.KatE), intKatE)
         ' The label is cut to 63 characters and aliases to 123. A missing alias is stored as NULL,
         ' not as empty text.
         theDLM.SQLParam(KatTable(KatGruppe), "Bezeichnung", Strings.Left(strBezeichnung, 63))
@@ -994,21 +996,21 @@ Public Class FFPrepMain
         ' order alone.
         Dim CmdTxt As String = "SELECT * FROM " & KatTable(iKatGruppe).Name & _
             String.Format(" ORDER BY [{0}], [{1}], [{2}], [{3}], [{4}]", _
-            DLM.KategorieColumn(DLM.Kategorie.Hauptgruppe), _
-            DLM.KategorieColumn(DLM.Kategorie.Warengruppe), _
-            DLM.KategorieColumn(DLM.Kategorie.Familie), _
-            DLM.KategorieColumn(DLM.Kategorie.Bauteil), _
-            DLM.KategorieColumn(DLM.Kategorie.Variante))
+            DLM.KategorieColumn(DLM.Kategorie.KatA), _
+            DLM.KategorieColumn(DLM.Kategorie.KatB), _
+            DLM.KategorieColumn(DLM.Kategorie.KatC), _
+            DLM.KategorieColumn(DLM.Kategorie.KatD), _
+            DLM.KategorieColumn(DLM.Kategorie.KatE))
         Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(CmdTxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
 
         With dr
             Try
                 While .Read
-                    Dim Kat_A As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.Hauptgruppe)))
-                    Dim Kat_B As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.Warengruppe)))
-                    Dim Kat_C As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.Familie)))
-                    Dim Kat_D As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.Bauteil)))
-                    Dim Kat_E As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.Variante)))
+                    Dim Kat_A As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatA)))
+                    Dim Kat_B As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatB)))
+                    Dim Kat_C As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatC)))
+                    Dim Kat_D As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatD)))
+                    Dim Kat_E As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatE)))
                     Dim Bezeichnung As String = .Item("Bezeichnung").ToString
                     If Bezeichnung IsNot Nothing Then
                         Dim KAX(4) As Integer
@@ -1511,7 +1513,7 @@ Public Class FFPrepMain
                     Try
                         SEP.open(pfad, False)
                         SEP.write(DLM.FieldIDs.Statusmerkmale, intstatus)
-                        SEP.write(DLM.FieldIDs.GeprueftAm, mDat)
+                        SEP.write(DLM.FieldIDs.Prüfdatum, mDat)
                         SEP.write(DLM.FieldIDs.Prüfbemerkung, comment)
                         SEP.close()
                     Catch ex As Exception

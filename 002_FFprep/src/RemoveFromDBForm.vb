@@ -184,7 +184,7 @@ Public Class RemoveFromDBForm
         Dim f As FileInfo
 
         For Each f In d.GetFiles
-            AddToSelection(Path & "\" & f.Name)
+            AddToSelection(IO.Path.Combine(Path, f.Name))
         Next
 
         If IncludeSubFolders Then

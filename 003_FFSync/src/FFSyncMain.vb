@@ -60,7 +60,7 @@ Module FFSyncMain
             errorList = New List(Of FileError)
             removeFromDB()
             ' Without a watched folder nothing is scanned and only the error is recorded.
-            If Not (isWatched(WatchFolder, config.AsString(ConfigItem.WatchedFolderList))) Then
+            If WatchFolder.Length = 0 OrElse Not (isWatched(WatchFolder, config.AsString(ConfigItem.WatchedFolderList))) Then
                 errorList.Add(New FileError("", "kein überwachtes Verzeichnis angegeben"))
             Else
                 Dim sFiles As List(Of String) = addFolderFilesToSelectionList(WatchFolder, True)

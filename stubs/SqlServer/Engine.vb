@@ -344,7 +344,9 @@ Public Module Engine
             r.Count = -1
         ElseIf Mt(st, "CREATE (UNIQUE )?(?:(?:NON)?CLUSTERED )?INDEX (.*?)(?: WITH ?\(.*\))?(?: ON {N})?", m) Then
             NeedOwner(s, "CREATE INDEX")
-            Sqlite(s, "CREATE " & m.Groups(1).Value & "INDEX " & m.Groups(2).Value, lits, pars, r)
+            ' SQL Server names an index per table, SQLite per database: the SQLite name carries the table.
+            Dim ix = Regex.Match(m.Groups(2).Value, "^(""[^""]+""|\w+)\s+ON\s+(""[^""]+""|\w+)(.*)$", IC)
+            Sqlite(s, "CREATE " & m.Groups(1).Value & "INDEX " & If(ix.Success, """" & Unq(ix.Groups(2).Value) & "." & Unq(ix.Groups(1).Value) & """ ON " & ix.Groups(2).Value & ix.Groups(3).Value, m.Groups(2).Value), lits, pars, r)
         ElseIf Mt(st, "DROP TABLE (IF EXISTS )?{N}", m) Then
             NeedOwner(s, "DROP TABLE")
             If m.Groups(1).Success OrElse TableExists(s, g(2)) Then Sqlite(s, "DROP TABLE IF EXISTS " & m.Groups(2).Value, lits, pars, r) Else Throw New SqlErr(3701, "Cannot drop the table '" & g(2) & "', because it does not exist or you do not have permission.")
