@@ -144,6 +144,17 @@ Public Class FFprepXlsTests
     End Sub
 
     <Fact>
+    Public Sub BlattformatExportKeepsTheLastRowOfATemplateAndFormat()
+        _Dlm.SQLExecute("DELETE FROM DLM_Blattformat")
+        Einfuegen(Tables(TableName.Blattformat), "A4.dft", "A4", 1.0, 2.0, "SK_alt")
+        Einfuegen(Tables(TableName.Blattformat), "A4.dft", "A4", 3.0, 4.0, "SK_neu")
+        Dim datei As String = Path.Combine(_Dir, "Blattformat.xls")
+        Klick("ButtonBlattformatExport_Click", datei)
+        Klick("ButtonBlattformate_Click", datei)
+        Assert.Equal({"A4.dft|A4|3|4|SK_neu"}, Zeilen("SELECT * FROM DLM_Blattformat"))
+    End Sub
+
+    <Fact>
     Public Sub EigenschaftenEinlesenSwapsTheColourAndRebuildsTheImportTable()
         ' A former Import table goes; only the displayed "import..." rows make the new one.
         Try : _Dlm.SQLExecute("CREATE TABLE Import ([Alt] nvarchar(255) NULL)") : Catch ex As SqlClient.SqlException : End Try
@@ -207,7 +218,8 @@ Public Class FFprepXlsTests
             Einfuegen(t, 1, -1, -1, -1, -1, "Gehäuse")
             Dim sql As String = "SELECT * FROM " & t.Name & " ORDER BY Hauptgruppe_Nummer, Warengruppe_Nummer, Familie_Nummer"
             Dim vorher As List(Of String) = Zeilen(sql)
-            Dim datei As String = Path.Combine(_Dir, "Kategorien_" & i & ".xls")
+            ' Sheet names are cut to 31 characters, and the export and the import agree on that.
+            Dim datei As String = Path.Combine(_Dir, "Kategorien_" & t.Name & ".xls")
             GetType(FFPrepMain).GetField("_einlesenKat", Bf).SetValue(_Main, False)
             Klick(menues(i), datei)
             GetType(FFPrepMain).GetField("_einlesenKat", Bf).SetValue(_Main, True)

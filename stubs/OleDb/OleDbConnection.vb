@@ -71,7 +71,8 @@ Namespace Global.System.Data.OleDb
             Return dt
         End Function
 
-        ' "[Sheet1$]", "Sheet1$" and "'My Sheet$'" all name a sheet of the workbook.
+        ' "[Sheet1$]", "Sheet1$" and "'My Sheet$'" all name a sheet of the workbook. A sheet name
+        ' holds at most 31 characters: a longer table name means the sheet named by its start.
         Friend Function Blatt(name As String) As ISheet
             If _State <> ConnectionState.Open Then Throw New InvalidOperationException("Die Verbindung ist nicht geöffnet.")
             Dim sh As ISheet = Workbook.GetSheet(BlattName(name))
@@ -80,7 +81,7 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Friend Shared Function BlattName(name As String) As String
-            Return name.Trim.Trim("'"c).TrimEnd("$"c)
+            Return Strings.Left(name.Trim.Trim("'"c).TrimEnd("$"c), 31)
         End Function
     End Class
 
