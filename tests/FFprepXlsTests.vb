@@ -49,10 +49,16 @@ Public Class FFprepXlsTests
 
     ''' <summary>Runs a click handler of the main window; its file dialog gets datei, a folder dialog ordner.</summary>
     Private Sub Klick(ByVal handler As String, ByVal datei As String, Optional ByVal ordner As String = Nothing)
-        Dim gesehen As New HashSet(Of Form)
+        Dim gesehen As New Dictionary(Of Form, Integer)
         Using t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso gesehen.Add(x)).ToList
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList
+                                       Dim n As Integer = 0
+                                       gesehen.TryGetValue(f, n)
+                                       gesehen(f) = n + 1
+                                       ' A dialog still open after 2 s refused the answer (a missing file, say): Cancel ends the job.
+                                       If n = 40 Then f.DialogResult = DialogResult.Cancel
+                                       If n > 0 Then Continue For
                                        ' Under Mono a common dialog shows a form whose field "owner" is the dialog: the answer
                                        ' is typed in and its OK button pressed, as a user does.
                                        Dim dlg As Object = f.GetType.GetField("owner", Bf)?.GetValue(f)
