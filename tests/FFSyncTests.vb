@@ -32,12 +32,12 @@ Public Class FFSyncTests
             IO.File.WriteAllLines(asm, {"[PropertySet SummaryInformation]", "Title||String|Getriebe", "[Family]", "Var1", "Var2", "[Links]", welle & "|0|2"})
             IO.File.WriteAllText(IO.Path.Combine(folder, "sub", "blatt.pdf"), "%PDF")
             IO.File.WriteAllText(IO.Path.Combine(folder, "getriebe.cfg"), "")
-            Dim docs As String = "SELECT " & String.Join(", ", DFN(FieldIDs.Filename), DFN(FieldIDs.Titel), DFN(FieldIDs.Gewicht), DFN(FieldIDs.SEVersion)) &
+            Dim docs As String = "SELECT " & String.Join(", ", DFN(FieldIDs.Filename), DFN(FieldIDs.Titel), DFN(FieldIDs.Gewicht), DFN(FieldIDs.SEVersion), DFN(FieldIDs.Level0)) &
                 " FROM " & Tables(TableIDs.DMS).Name & " d WHERE d." & DFN(FieldIDs.PathAndName) & " LIKE @PathAndName ORDER BY 1"
             Dim ofDocs As String = " JOIN " & Tables(TableIDs.DMS).Name & " d ON d.Id = x.Id WHERE d." & DFN(FieldIDs.PathAndName) & " LIKE @PathAndName"
 
             Assert.Equal(0, RunFFSync(folder))
-            Assert.Equal({"blatt.pdf||0|-1", "getriebe.asm|Getriebe||0", "getriebe.asm!Var1|Getriebe||0", "getriebe.asm!Var2|Getriebe||0", "welle.par|Welle|1.5|105"},
+            Assert.Equal({"blatt.pdf||0|-1|sub", "getriebe.asm|Getriebe||0|", "getriebe.asm!Var1|Getriebe||0|", "getriebe.asm!Var2|Getriebe||0|", "welle.par|Welle|1.5|105|"},
                          Rows(dlm, folder, docs))
             Assert.Equal({"Kunde|Muster"}, Rows(dlm, folder, "SELECT x.Name, x.SWert FROM " & Tables(TableIDs.DMSCustomProps).Name & " x" & ofDocs))
             Assert.Equal({"welle.par|2"}, Rows(dlm, folder, "SELECT x.LinkDateiname, x.Anzahl FROM " & Tables(TableIDs.DMSasmLinks).Name & " x" & ofDocs))
@@ -45,13 +45,13 @@ Public Class FFSyncTests
 
             IO.File.WriteAllLines(welle, {"[File]", "CreatedVersion|105", "[PropertySet SummaryInformation]", "Title||String|Welle 2"})
             Assert.Equal(0, RunFFSync(folder))
-            Assert.Equal("welle.par|Welle 2||105", Rows(dlm, folder, docs).Last)
+            Assert.Equal("welle.par|Welle 2||105|", Rows(dlm, folder, docs).Last)
             Assert.Equal(5, Rows(dlm, folder, docs).Count)
 
             ' Without a folder argument the first watched folder is taken; the assembly leaves with its members.
             IO.File.Delete(asm)
             Assert.Equal(0, RunFFSync())
-            Assert.Equal({"blatt.pdf||0|-1", "welle.par|Welle 2||105"}, Rows(dlm, folder, docs))
+            Assert.Equal({"blatt.pdf||0|-1|sub", "welle.par|Welle 2||105|"}, Rows(dlm, folder, docs))
             Assert.Equal(1, RunFFSync())
         Finally
             IO.Directory.Delete(folder, True)

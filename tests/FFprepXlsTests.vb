@@ -228,6 +228,7 @@ Public Class FFprepXlsTests
             Dim datei As String = Path.Combine(_Dir, "Kategorien_" & t.Name & ".xls")
             GetType(FFPrepMain).GetField("_einlesenKat", Bf).SetValue(_Main, False)
             Klick(menues(i), datei)
+            _Dlm.SQLExecute("DELETE FROM " & t.Name)
             GetType(FFPrepMain).GetField("_einlesenKat", Bf).SetValue(_Main, True)
             Klick(menues(i), datei)
             Assert.Equal(vorher, Zeilen(sql))

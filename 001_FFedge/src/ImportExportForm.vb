@@ -83,7 +83,7 @@ Friend Class ImportExportForm
             End If
 
             If Exportdatei.Text.ToLower.EndsWith(".xls") Then
-                Fehler = XLSWrite(GetFields(doc, TableExport, Index), Index, Exportdatei.Text)
+                Fehler = Not XLSWrite(GetFields(doc, TableExport, Index), Index, Exportdatei.Text)
             Else
                 Fehler = TPLWrite(GetFields(doc, TableExport, Index), Exportdatei.Text)
             End If
@@ -378,7 +378,7 @@ Friend Class ImportExportForm
         Dim wherexls As String = "WHERE "
 
         For Each feld As KeyValuePair(Of [String], [String]) In Index
-            wherexls = wherexls & "[" & feld.Key & "] = ?"
+            wherexls = wherexls & If(wherexls = "WHERE ", "", " AND ") & "[" & feld.Key & "] = ?"
             myCmd.Parameters.AddWithValue("?", If(feld.Value, ""))
         Next
 

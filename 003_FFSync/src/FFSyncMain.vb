@@ -145,7 +145,7 @@ Module FFSyncMain
         Dim fi As FileInfo
         For Each fi In di.GetFiles
             If IsFileToAdd(fi.Name) Then
-                liFiles.Add(Path & "\" & fi.Name)
+                liFiles.Add(IO.Path.Combine(Path, fi.Name))
             End If
         Next
         System.Windows.Forms.Application.DoEvents()
@@ -797,7 +797,7 @@ Module FFSyncMain
                 End If
             End If
         Next
-        If watchedFolder.StartsWith("\") Then
+        If watchedFolder.StartsWith(IO.Path.DirectorySeparatorChar) Then
             watchedFolder = watchedFolder.Substring(1)
         End If
         watchedFolder = System.IO.Path.GetDirectoryName(watchedFolder)
@@ -805,7 +805,7 @@ Module FFSyncMain
         ' \\srv\cad and file \\srv\cad\Proj\A\x.par give {"Proj", "A", "", "", ""}; deeper levels
         ' are dropped and a file directly in the watched folder gets five empty strings.
         Dim retVal() As String = {"", "", "", "", ""}
-        Dim Dirs() As String = watchedFolder.Split("\"c)
+        Dim Dirs() As String = watchedFolder.Split(IO.Path.DirectorySeparatorChar)
         Dim MaxIndex As Integer = Dirs.Length - 1
         If MaxIndex > 4 Then
             MaxIndex = 4
