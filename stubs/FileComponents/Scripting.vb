@@ -28,10 +28,10 @@ Namespace Scripting
             Me.Info = info
         End Sub
 
-        ''' <summary>"D:" on Windows (no trailing backslash), the mount point elsewhere.</summary>
+        ''' <summary>"D:" on Windows, the mount point elsewhere ("" for "/"): no trailing separator.</summary>
         Public ReadOnly Property Path As String
             Get
-                Return Info.Name.TrimEnd("\"c)
+                Return Info.Name.TrimEnd("\"c, "/"c)
             End Get
         End Property
 
