@@ -12,12 +12,10 @@ Public Class FFSyncTests
     <Fact>
     Public Sub SyncAddsUpdatesAndRemovesTheRowsOfTheFolder()
         Dim oldServer As String = GetRegistryValue("SQLServer")
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        SQLServerNameOfRegistry = Environment.MachineName & If(String.IsNullOrEmpty(port) OrElse port = "1433", "", "," & port)
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ffsync" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "sub"))
         Try
-            Dim dlm As DLM = CreateDlmSeAsFFprep()
+            Dim dlm As DLM = TestDatabase.Verbinden(True)
             ' The settings as ConfigForm saves them, plus the other document types to take.
             Dim cfg As New ConfigClass
             cfg.Load(Nothing)
@@ -58,25 +56,6 @@ Public Class FFSyncTests
             If oldServer IsNot Nothing Then SQLServerNameOfRegistry = oldServer
         End Try
     End Sub
-
-    ''' <summary>Drops DLM_SE as FFprep's delete button does and makes it anew with CreateDatabaseForm's steps.</summary>
-    Private Shared Function CreateDlmSeAsFFprep() As DLM
-        Dim dlm As New DLM(SQLServerNameOfRegistry)
-        If dlm.SQLExecute("SELECT * FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) IsNot Nothing Then
-            dlm.SQLExecute("ALTER DATABASE DLM_SE SET SINGLE_USER WITH ROLLBACK IMMEDIATE", DBCmd.NonQuery, "master", Nothing)
-            dlm.SQLExecute("DROP DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-            SqlClient.SqlConnection.ClearAllPools()
-        End If
-        dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        ' The progress page's steps after CREATE DATABASE, without showing the wizard.
-        Using form As New FFprep.CreateDatabaseForm
-            GetType(FFprep.CreateDatabaseForm).GetField("theDLM", Bf).SetValue(form, dlm)
-            For Each stepName As String In {"CreateTables", "CreateIndexes", "CreateRoles"}
-                GetType(FFprep.CreateDatabaseForm).GetMethod(stepName, Bf).Invoke(form, Nothing)
-            Next
-        End Using
-        Return dlm
-    End Function
 
     ''' <summary>Main as a new process runs it: its own command line and counts starting at zero.</summary>
     Private Shared Function RunFFSync(ParamArray args As String()) As Integer

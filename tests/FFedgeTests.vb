@@ -22,18 +22,7 @@ Public Class FFedgeTests
     Private WithEvents Uhr As New Timer With {.Interval = 200}
 
     Public Sub New()
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        SQLServerNameOfRegistry = "127.0.0.1" & If(String.IsNullOrEmpty(port), "", "," & port)
-        _Dlm = New DLM(SQLServerNameOfRegistry)
-        If _Dlm.SQLExecute("SELECT name FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) Is Nothing Then
-            _Dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        End If
-        For Each t As TableSpec In Tables.Values
-            Try
-                _Dlm.SQLExecute("CREATE TABLE " & t.Name & " (" & String.Join(", ", t.Fields.Select(Function(f) "[" & f.Name & "] " & f.TypeSpec)) & " " & t.MoreArgs & ")", DBCmd.NonQuery, "DLM_SE", Nothing)
-            Catch ex As SqlClient.SqlException
-            End Try
-        Next
+        _Dlm = TestDatabase.Verbinden()
         IO.Directory.CreateDirectory(_Ordner)
         Datei("dummy.par", "")
         Datei("din part.par", "[Models]", "Vorlage|1000|0.001|0.06")
@@ -50,6 +39,7 @@ Public Class FFedgeTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Uhr.Stop()
+        IO.Directory.Delete(_Ordner, True)
         SetRegistryValue("SQLServer", _OldServer)
     End Sub
 

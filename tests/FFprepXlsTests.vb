@@ -25,18 +25,7 @@ Public Class FFprepXlsTests
     Private ReadOnly _Boxen As New List(Of String)
 
     Public Sub New()
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        SQLServerNameOfRegistry = Environment.MachineName & If(String.IsNullOrEmpty(port), "", "," & port)
-        _Dlm = New DLM(SQLServerNameOfRegistry)
-        If _Dlm.SQLExecute("SELECT name FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) Is Nothing Then
-            _Dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        End If
-        For Each t As TableSpec In Tables.Values
-            Try
-                _Dlm.SQLExecute("CREATE TABLE " & t.Name & " (" & String.Join(", ", t.Fields.Select(Function(f) "[" & f.Name & "] " & f.TypeSpec)) & " " & t.MoreArgs & ")", DBCmd.NonQuery, "DLM_SE", Nothing)
-            Catch ex As SqlClient.SqlException
-            End Try
-        Next
+        _Dlm = TestDatabase.Verbinden()
         GetType(FFPrepMain).GetField("theDLM", Bf).SetValue(_Main, _Dlm)
         Directory.CreateDirectory(_Dir)
     End Sub

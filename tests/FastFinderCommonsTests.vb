@@ -62,20 +62,7 @@ Public Class FastFinderCommonsDbTests
     Private ReadOnly _Dlm As DLM
 
     Public Sub New()
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        ' Mono resolves this machine's own name to its network address, where the stand-in does not listen.
-        SQLServerNameOfRegistry = "127.0.0.1" & If(String.IsNullOrEmpty(port), "", "," & port)
-        _Dlm = New DLM(SQLServerNameOfRegistry)
-        If _Dlm.SQLExecute("SELECT name FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) Is Nothing Then
-            _Dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        End If
-        ' The tables as CreateDatabaseForm makes them; existing ones are kept.
-        For Each t As TableSpec In Tables.Values
-            Try
-                _Dlm.SQLExecute("CREATE TABLE " & t.Name & " (" & String.Join(", ", t.Fields.Select(Function(f) "[" & f.Name & "] " & f.TypeSpec)) & " " & t.MoreArgs & ")", DBCmd.NonQuery, "DLM_SE", Nothing)
-            Catch ex As SqlClient.SqlException
-            End Try
-        Next
+        _Dlm = TestDatabase.Verbinden()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -14,18 +14,7 @@ Public Class GenerateFileNameTests
     Private ReadOnly _Sep As String = "-" & Guid.NewGuid.ToString("N").Substring(0, 6) & "-"
 
     Public Sub New()
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        SQLServerNameOfRegistry = Environment.MachineName & If(String.IsNullOrEmpty(port), "", "," & port)
-        _Dlm = New DLM(SQLServerNameOfRegistry)
-        If _Dlm.SQLExecute("SELECT name FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) Is Nothing Then
-            _Dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        End If
-        For Each t As TableSpec In Tables.Values
-            Try
-                _Dlm.SQLExecute("CREATE TABLE " & t.Name & " (" & String.Join(", ", t.Fields.Select(Function(f) "[" & f.Name & "] " & f.TypeSpec)) & " " & t.MoreArgs & ")", DBCmd.NonQuery, "DLM_SE", Nothing)
-            Catch ex As SqlClient.SqlException
-            End Try
-        Next
+        _Dlm = TestDatabase.Verbinden()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
