@@ -21,4 +21,13 @@ stop() { [ -n "$SERVER_PID" ] && kill "$SERVER_PID" 2>/dev/null || true; }
 trap stop EXIT
 
 RUNNER=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472)/xunit.console.exe
-xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none
+# A dialog left open would wait for a user: the run is cut off after 40 minutes.
+set +e
+timeout 2400 xvfb-run -a mono "$RUNNER" tests/bin/Debug/Tests.dll -parallel none | tee "$DATA/tests.log"
+rc=${PIPESTATUS[0]}
+set -e
+sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$DATA/tests.log" |
+  while read -r total errors failed skipped; do
+    echo "$((total - failed - skipped)) passed, $((failed + errors)) failed, $skipped skipped"
+  done
+exit "$rc"
