@@ -26,6 +26,8 @@ Public Class FFprepXlsTests
 
     Public Sub New()
         _Dlm = TestDatabase.Verbinden()
+        ' Mono's file dialogs start in the user's desktop folder and refuse to save while it is missing.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         GetType(FFPrepMain).GetField("theDLM", Bf).SetValue(_Main, _Dlm)
         Directory.CreateDirectory(_Dir)
     End Sub

@@ -416,6 +416,7 @@ Partial Friend Class FFDocument
             End If
         End Get
         Set(ByVal value As SEPropType)
+            If DB.Config.DokColumnByFieldID(fid).SEProperty Is Nothing Then Return ' not kept in the file (path, file name...)
             Dim SetNameId As DLM.SEPropertySetNameIds = DB.Config.DokColumnByFieldID(fid).SEProperty.SetNameId
             Dim SetName As String = DLM.SEPropertySetNames(SetNameId)
             Dim ID As Object = DB.Config.DokColumnByFieldID(fid).SEProperty.ID
