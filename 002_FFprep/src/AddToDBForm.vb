@@ -1038,6 +1038,8 @@ Public Class AddToDBForm
         Dim frm As New AddedFilesErrorsForm
         Dim Selection As ArrayList = frm.Execute(AddErrorFiles, _
                 Config.firstWatchFolder(), trans)
+        ' The files the form hands back for another try go back to the selection page.
+        If Selection IsNot Nothing Then SelectedFilesList.Clear() : SelectedFilesList.AddRange(Selection) : IsFinished = PageSelectFiles
         AddedFilesChanged()
     End Sub
 
