@@ -25,13 +25,10 @@ Public Class FFprepTests
     Private ReadOnly _Boxen As New List(Of String)
 
     Public Sub New()
-        Dim port As String = Environment.GetEnvironmentVariable("SQLSTUB_PORT")
-        ' Only a server name that starts with this machine's name lets the program create DLM_SE.
-        _Server = Environment.MachineName & If(String.IsNullOrEmpty(port), "", "," & port)
-        SQLServerNameOfRegistry = _Server
         SetRegistryValue("Language", "de")
-        _Dlm = New DLM(_Server)
-        Datenbank()
+        _Dlm = TestDatabase.Verbinden()
+        ' This machine's name: only such a server name lets the program create DLM_SE.
+        _Server = SQLServerNameOfRegistry
         _Dlm.SQLExecute("DELETE FROM DLM_Konfiguration")
         Directory.CreateDirectory(_Dir)
     End Sub
@@ -40,23 +37,10 @@ Public Class FFprepTests
         ' The next test starts with a new main window (its Load runs again).
         FFprep.My.MyProject.Forms.FFPrepMain = Nothing
         SqlConnection.ClearAllPools()
-        Datenbank()
+        TestDatabase.Verbinden()
         Directory.Delete(_Dir, True)
         SetRegistryValue("SQLServer", _OldServer)
         SetRegistryValue("Language", _OldLanguage)
-    End Sub
-
-    ''' <summary>DLM_SE with the tables of DLM.Tables, as the other test classes expect it.</summary>
-    Private Sub Datenbank()
-        If _Dlm.SQLExecute("SELECT name FROM MASTER.DBO.SYSDATABASES WHERE NAME='DLM_SE'", DBCmd.Scalar, "master", Nothing) Is Nothing Then
-            _Dlm.SQLExecute("CREATE DATABASE DLM_SE", DBCmd.NonQuery, "master", Nothing)
-        End If
-        For Each t As TableSpec In Tables.Values
-            Try
-                _Dlm.SQLExecute("CREATE TABLE " & t.Name & " (" & String.Join(", ", t.Fields.Select(Function(f) "[" & f.Name & "] " & f.TypeSpec)) & " " & t.MoreArgs & ")", DBCmd.NonQuery, "DLM_SE", Nothing)
-            Catch ex As SqlException
-            End Try
-        Next
     End Sub
 
     ''' <summary>A member (control, field) of o or of its base classes, private ones included.</summary>
