@@ -45,7 +45,8 @@ Partial Public Module Configuration
             _LoadedNames = New List(Of String)(_Values.Keys)
             If _trans Is Nothing Then
                 _trans = New TranslationClass
-                _trans.Language = AsString(ConfigItem.Language)
+                ' Without a language of its own the one kept in the registry stays.
+                If AsString(ConfigItem.Language).Length > 0 Then _trans.Language = AsString(ConfigItem.Language)
             End If
         End Sub
 
@@ -139,6 +140,7 @@ Partial Public Module Configuration
                 Case ConfigItem.Kategorien, ConfigItem.Stichwoerter : Return New String() {}
                 Case ConfigItem.ADOMaxVerzoegerungDokW : Return 5
                 Case ConfigItem.LfdNr To ConfigItem.LfdNrPwd : Return 0L
+                Case ConfigItem.UserGroup : Return UserGroup.Betrachter
                 Case Else : Return ""
             End Select
         End Function
