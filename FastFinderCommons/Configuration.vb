@@ -64,9 +64,9 @@ Partial Public Module Configuration
         End Sub
     End Class
 
-    Public Class AnwenderPermissions
+    ''' <summary>The delete right for each document status 0 to 5.</summary>
+    Public MustInherit Class DeletePermissions
         Private ReadOnly _Delete(5) As DeletePermission
-        Public MayKat, MayKatAll, UndoFreigabe, UndoFreigabeAll As Boolean
         Public Property MayDeleteStatus(ByVal status As Integer) As DeletePermission
             Get
                 Return _Delete(status)
@@ -77,17 +77,14 @@ Partial Public Module Configuration
         End Property
     End Class
 
+    Public Class AnwenderPermissions
+        Inherits DeletePermissions
+        Public MayKat, MayKatAll, UndoFreigabe, UndoFreigabeAll As Boolean
+    End Class
+
     Public Class PrueferPermissions
-        Private ReadOnly _Delete(5) As DeletePermission
+        Inherits DeletePermissions
         Public MayKat, MayUndoFreigabe As Boolean
-        Public Property MayDeleteStatus(ByVal status As Integer) As DeletePermission
-            Get
-                Return _Delete(status)
-            End Get
-            Set(ByVal value As DeletePermission)
-                _Delete(status) = value
-            End Set
-        End Property
     End Class
 
     Public Class ViewerPermissions
