@@ -9,7 +9,8 @@ Partial Public Module Configuration
     ''' </summary>
     Public Class ConfigClass
         Private ReadOnly _Values As New Dictionary(Of String, Dictionary(Of ConfigItem, Object))(StringComparer.OrdinalIgnoreCase)
-        Private _LoadedNames As New List(Of String)
+        ''' <summary>Users whose records were changed since they were loaded or saved.</summary>
+        Private ReadOnly _Changed As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Private _User As String = ""
         Private _trans As TranslationClass
         Private _EventsOff As Boolean
@@ -21,16 +22,17 @@ Partial Public Module Configuration
             _Values("") = New Dictionary(Of ConfigItem, Object)
         End Sub
 
-        ''' <summary>Loads the records of userName and of "" (all records when userName is Nothing)
-        ''' from the server of SQLServerNameOfRegistry.</summary>
-        Public Sub Load(ByVal userName As String)
+        ''' <summary>Loads the records of userName and of "" (all records when userName is Nothing or
+        ''' allUsers is set) from the server of SQLServerNameOfRegistry.</summary>
+        Public Sub Load(ByVal userName As String, Optional ByVal allUsers As Boolean = False)
             _Values.Clear()
+            _Changed.Clear()
             _Values("") = New Dictionary(Of ConfigItem, Object)
             _User = If(userName, "")
             Dim dlm As New DLM(SQLServerNameOfRegistry)
             Dim t As DLM.TableSpec = DLM.Tables(10)
             Dim sql As String = "SELECT Benutzer, Eintrag, Wert FROM " & t.Name
-            If userName IsNot Nothing Then
+            If userName IsNot Nothing AndAlso Not allUsers Then
                 sql &= " WHERE Benutzer = @Benutzer OR Benutzer = ''"
                 dlm.SQLParam(t, "Benutzer", userName)
             End If
@@ -42,7 +44,6 @@ Partial Public Module Configuration
             Finally
                 dr.Close()
             End Try
-            _LoadedNames = New List(Of String)(_Values.Keys)
             If _trans Is Nothing Then
                 _trans = New TranslationClass
                 ' Without a language of its own the one kept in the registry stays.
@@ -50,14 +51,11 @@ Partial Public Module Configuration
             End If
         End Sub
 
-        ''' <summary>Replaces the stored records of every loaded user by the current ones.</summary>
+        ''' <summary>Replaces the stored records of every user whose records were changed by the current
+        ''' ones; the records of the other users stay as they are stored.</summary>
         Public Sub Save(ByVal dlm As DLM)
             Dim t As DLM.TableSpec = DLM.Tables(10)
-            Dim users As New List(Of String)(_LoadedNames)
-            For Each u As String In _Values.Keys
-                If Not users.Contains(u, StringComparer.OrdinalIgnoreCase) Then users.Add(u)
-            Next
-            For Each u As String In users
+            For Each u As String In _Changed
                 dlm.clearSQLParams()
                 dlm.SQLParam(t, "Benutzer", u)
                 dlm.SQLExecute("DELETE FROM " & t.Name & " WHERE Benutzer = @Benutzer", DLM.DBCmd.NonQuery, "DLM_SE", Nothing)
@@ -70,7 +68,7 @@ Partial Public Module Configuration
                     Next
                 End If
             Next
-            _LoadedNames = New List(Of String)(_Values.Keys)
+            _Changed.Clear()
         End Sub
 
         Public Property trans As TranslationClass
@@ -120,6 +118,7 @@ Partial Public Module Configuration
         End Sub
 
         Private Sub Changed(ByVal item As ConfigItem, ByVal user As String, ByVal value As Object)
+            _Changed.Add(user)
             If _EventsOff Then Return
             RaiseEvent ValueChanged(Me, item)
             RaiseEvent ValueChangedEx(Me, item, user, value)
@@ -240,8 +239,8 @@ Partial Public Module Configuration
                     cc.SEProperty = New DLM.SEProperty(p.SetNameId, p.ID)
                 End If
             ElseIf fid <> DLM.FieldIDs.ErstelltMitVersion AndAlso fid <> DLM.FieldIDs.Status Then
-                ' Fields outside the document table are kept as custom properties of their name.
-                cc.SEProperty = New DLM.SEProperty(DLM.SEPropertySetNameIds.Custom, DLM.DFN(fid))
+                ' Fields outside the document table are kept as custom properties of the add-in.
+                cc.SEProperty = New DLM.SEProperty(DLM.SEPropertySetNameIds.Custom, DLM.CustomPropertyName(fid))
             End If
             Return cc
         End Function

@@ -128,20 +128,20 @@ Partial Public Class DLM
             SE(FieldIDs.Material, nv, SEPropertySetNameIds.MechanicalModeling, "Material"),
             SE(FieldIDs.Gewicht, SqlDbType.Float, SEPropertySetNameIds.Custom, "DLM_Gewicht")}
         For Each fid As FieldIDs In New FieldIDs() {FieldIDs.ANr, FieldIDs.RevText, FieldIDs.RevisionVon, FieldIDs.ErstelltVon, FieldIDs.geprueftvon, FieldIDs.Statusnummer, FieldIDs.Prüfbemerkung}
-            docs.Add(SE(fid, nv, SEPropertySetNameIds.Custom, DFN(fid)))
+            docs.Add(SE(fid, nv, SEPropertySetNameIds.Custom, CustomPropertyName(fid)))
         Next
-        docs.Add(SE(FieldIDs.Statusmerkmale, SqlDbType.Int, SEPropertySetNameIds.Custom, DFN(FieldIDs.Statusmerkmale)))
+        docs.Add(SE(FieldIDs.Statusmerkmale, SqlDbType.Int, SEPropertySetNameIds.Custom, CustomPropertyName(FieldIDs.Statusmerkmale)))
         For Each fid As FieldIDs In New FieldIDs() {FieldIDs.RevDatum, FieldIDs.ErstelltAm, FieldIDs.GeprueftAm}
-            docs.Add(SE(fid, SqlDbType.DateTime, SEPropertySetNameIds.Custom, DFN(fid)))
+            docs.Add(SE(fid, SqlDbType.DateTime, SEPropertySetNameIds.Custom, CustomPropertyName(fid)))
         Next
         For i As Integer = FieldIDs.SummaryDocStatus To FieldIDs.OK
-            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, DFN(i)))
+            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, CustomPropertyName(CType(i, FieldIDs))))
         Next
         For i As Integer = FieldIDs.AliasA To FieldIDs.AliasG
-            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, DFN(i)))
+            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, CustomPropertyName(CType(i, FieldIDs))))
         Next
         For i As Integer = FieldIDs.Benutz1Wert To FieldIDs.Benutz10Wert
-            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, DFN(i)))
+            docs.Add(SE(CType(i, FieldIDs), nv, SEPropertySetNameIds.Custom, CustomPropertyName(CType(i, FieldIDs))))
         Next
         AddTable(0, "DLM_Dokumente", docs)
         AddTable(1, "DLM_DokuWerteBen", New List(Of FieldSpec) From {
@@ -229,6 +229,15 @@ Partial Public Class DLM
     ''' <summary>Name of the custom property that holds the main value when there is no variable.</summary>
     Public Shared Function HauptwertPropertyName(ByVal hw As Hauptwert) As String
         Return "DLM_HW_" & hw.ToString
+    End Function
+    ''' <summary>Name of the custom property that holds a field kept in the Custom set: "DLM_" and its
+    ''' column name; the scale and the main values have the names that setMassstab and getHauptwert use.</summary>
+    Public Shared Function CustomPropertyName(ByVal fid As FieldIDs) As String
+        Select Case fid
+            Case FieldIDs.Masstab : Return "DLM_Massstab"
+            Case FieldIDs.num_HW_A To FieldIDs.num_HW_G : Return HauptwertPropertyName(CType(fid - FieldIDs.num_HW_A, Hauptwert))
+            Case Else : Return "DLM_" & DFN(fid)
+        End Select
     End Function
     ''' <summary>Alias column of the category tables (= DFN of AliasA to AliasG).</summary>
     Public Shared Function HauptwertDescrColumn(ByVal hw As Hauptwert) As String

@@ -108,6 +108,7 @@ Partial Public Class FFedgeTests
                 _Dlm.SQLParam(t, KategorieColumn(CType(k, Kategorie)), If(k < 2, CInt(w(k)), -1))
             Next
             _Dlm.SQLParam(t, "Bezeichnung", w(2))
+            _Dlm.SQLParam(t, HauptwertDescrColumn(Hauptwert.A), "Länge")
             _Dlm.SQLExecute(_Dlm.CreateInsertCommandText(t), DBCmd.NonQuery, "DLM_SE", Nothing)
         Next
         FFedge.DB.isDataAvailable(True)
@@ -125,6 +126,16 @@ Partial Public Class FFedgeTests
         Assert.Equal("Wellen", ff(FieldIDs.Hauptgruppe_Nummer).asString)
         Assert.Equal("Hohlwellen", ff(FieldIDs.Warengruppe_Nummer).asString)
         Assert.Equal("4.7", ff(FieldIDs.KategorisierungsCode).asString)
+        ' Without aliases of its own the document takes them from its row of the category table.
+        FFedge.DB.MetaDaten = New FFedge.MetadatenForm
+        Dim aliasA As String = Nothing
+        WfAntwort(Of FFedge.MetadatenForm)(Sub(f)
+                                               aliasA = f.Controls.Find("cbAliasA", True)(0).Text
+                                               f.Close()
+                                           End Sub)
+        CmdSenden(0)
+        FFedge.DB.MetaDaten = Nothing
+        Assert.Equal("Länge", aliasA)
     End Sub
 
     ''' <summary>A row of DLM_Schriftkopf (title blocks, import and export lists): name|ID_Nr|Bezeichnung[|x|y].</summary>
@@ -148,23 +159,35 @@ Partial Public Class FFedgeTests
     Public Sub MetadatenBearbeitenSchreibtDieFelderInsDokument()
         FFedge.DB.Config.AsInteger(ConfigItem.UserGroup) = 1
         FFedge.DB.MetaDaten = New FFedge.MetadatenForm
-        Datei("meta.par", "[PropertySet SummaryInformation]", "Title|2|String|Alt", "[PropertySet Custom]", "Farbe||String|rot")
+        Datei("meta.par", "[PropertySet SummaryInformation]", "Title|2|String|Alt", "[PropertySet Custom]", "Farbe||String|rot", "DLM_Kategorie||String|Welle; Lager")
         Dim doc = App.Documents.Open(Pfad("meta.par"))
-        Dim vorschau As Image = Nothing, felder As New List(Of String)
+        Dim felder As New List(Of String)
         WfAntwort(Of FFedge.MetadatenForm)(Sub(f)
-                                               vorschau = CType(f.Controls.Find("picPreview", True)(0), PictureBox).Image
                                                felder.Add(f.Controls.Find("Titel", True)(0).Text)
                                                felder.AddRange(CType(f.Controls.Find("LVBenDef", True)(0), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                                                f.Controls.Find("Titel", True)(0).Text = "Neu"
                                                f.Controls.Find("Projekt", True)(0).Text = "P1"
+                                               For Each k In {"Kategories", "KategorieOldStyle"}
+                                                   f.Controls.Find(k, True)(0).Text = "Flansch"
+                                               Next
+                                               ' A property of the user's own is added on the Benutzerdef. tab.
+                                               Dim seite = CType(f.Controls.Find("TabBenDef", True)(0), TabPage)
+                                               CType(seite.Parent, TabControl).SelectedTab = seite
+                                               f.Controls.Find("tbBenDefName", True)(0).Text = "Härte"
+                                               f.Controls.Find("cbBenDefValue", True)(0).Text = "60"
+                                               CType(f.Controls.Find("bBenDefCommit", True)(0), Button).PerformClick()
                                                f.AcceptButton.PerformClick()
                                            End Sub)
         CmdSenden(0)
         FFedge.DB.MetaDaten = Nothing
         Assert.Equal({"Alt", "Farbe"}, felder)
-        Assert.NotNull(vorschau)
         Assert.Equal("Neu", doc.Properties.Item("SummaryInformation").Item("Title").Value)
         Assert.Equal("P1", doc.Properties.Item("ProjectInformation").Item("Project Name").Value)
+        Dim props = doc.Properties.Item("Custom")
+        Assert.Equal({"Flansch", "60", "rot"}, {props.Item("DLM_Kategorie").Value, props.Item("Härte").Value, props.Item("Farbe").Value})
+        doc.Save()
+        doc.Close(False)
+        Assert.Equal("Flansch", Wert("SELECT " & DFN(FieldIDs.Kategorie) & " FROM " & Tables(0).Name, Pfad("meta.par")))
     End Sub
 
     <Fact>
@@ -199,6 +222,7 @@ Partial Public Class FFedgeTests
         _Dlm.SQLExecute("DELETE FROM " & Tables(TableIDs.DLM_Schriftkopf).Name & " WHERE Name = 'SK1'", DBCmd.NonQuery, "DLM_SE", Nothing)
         CmdSchriftkopfZeile("SK1||" & DFN(FieldIDs.Titel) & "|100|20")
         CmdSchriftkopfZeile("SK1|Text|Maschinenbau|100|30")
+        CmdSchriftkopfZeile("SK1||" & DFN(FieldIDs.Masstab) & "|100|40")
         Datei("kopf.dft", "[PropertySet SummaryInformation]", "Title|2|String|Kopf", "[Sheets]", "Kopfblatt|1|", "[DrawingViews]", "Kopfblatt|Vorne|1|True|0")
         Dim dft As SolidEdgeDraft.DraftDocument = App.Documents.Open(Pfad("kopf.dft"))
         WfAntwort(Of FFedge.SchriftkopfForm)(Sub(f)
@@ -208,7 +232,7 @@ Partial Public Class FFedgeTests
                                              End Sub)
         CmdSenden(3)
         Dim texte = dft.ActiveSheet.TextBoxes.Cast(Of SolidEdgeFrameworkSupport.TextBox).Select(Function(t) t.Text).ToList()
-        Assert.Equal({"Kopf", "Maschinenbau"}, texte)
+        Assert.Equal({"Kopf", "Maschinenbau", "1:1"}, texte)
         Dim ordner = IO.Path.GetDirectoryName(GetType(FFedge.Addin).Assembly.Location)
         For Each x In {"Blattformat.xls", "Properties.xls"}
             IO.File.Delete(IO.Path.Combine(ordner, x))

@@ -112,29 +112,34 @@ Public Class FFedgeTests
         FFedge.DB.Config.AsBoolean(ConfigItem.SevollerSchutz) = True
         ' What OnConnectToEnvironment does after a valid licence.
         FFedge.DB.MetaDaten = New FFedge.MetadatenForm
-        Datei("ohne.par", "[PropertySet Custom]", "Statusnummer|2|String|3", "[Models]", "Stift|7850|0.0001|0.05")
+        Datei("ohne.par", "[PropertySet Custom]", "DLM_Statusnummer|2|String|3", "[Models]", "Stift|7850|0.0001|0.05")
         Dim doc = App.Documents.Open(Pfad("ohne.par"))
         doc.Save()
         Dim props = doc.Properties.Item("Custom")
         Assert.Equal(0.785, CDbl(props.Item("DLM_Gewicht").Value), 6)
-        Assert.Equal(_Dlm.UserName, props.Item("ReleaseDate").Value)
+        Assert.Equal(_Dlm.UserName, props.Item("DLM_ReleaseDate").Value)
         Assert.Equal(3, CInt(doc.Status))
         Assert.Contains(Dialoge, Function(d) d.StartsWith("Pflichtfeldeingabe (ohne.par)"))
         Datei("z.dft", "[PropertySet SummaryInformation]", "Title|2|String|Z", "[Sheets]", "Blatt1|1|", "[DrawingViews]", "Blatt1|Vorne|2|True|0")
         doc = App.Documents.Open(Pfad("z.dft"))
         doc.Save()
         props = doc.Properties.Item("Custom")
-        Assert.Equal(_Dlm.UserName, props.Item("Creator").Value)
+        Assert.Equal(_Dlm.UserName, props.Item("DLM_Creator").Value)
         Assert.Equal("2:1", props.Item("DLM_Massstab").Value)
         FFedge.DB.MetaDaten = Nothing
         FFedge.DB.Config.AsBoolean(ConfigItem.Pflichtfelder) = False
         FFedge.DB.Config.AsBoolean(ConfigItem.SevollerSchutz) = False
+        ' A weldment gets the weight of its model as a part does.
+        Datei("naht.pwd", "[Models]", "Naht|7850|0.001|0.1")
+        doc = App.Documents.Open(Pfad("naht.pwd"))
+        doc.Save()
+        Assert.Equal(7.85, CDbl(doc.Properties.Item("Custom").Item("DLM_Gewicht").Value), 6)
     End Sub
 
     <Fact>
     Public Sub ClosingWritesTheSavedDocumentAndReleasedOnesBecomeReadOnlyQuittingClosesAll()
         FFedge.DB.Config.AsBoolean(ConfigItem.SevollerSchutz) = False
-        Datei("frei.par", "[PropertySet SummaryInformation]", "Title|2|String|Frei", "[PropertySet Custom]", "Statusnummer|2|String|3")
+        Datei("frei.par", "[PropertySet SummaryInformation]", "Title|2|String|Frei", "[PropertySet Custom]", "DLM_Statusnummer|2|String|3")
         Dim doc = App.Documents.Open(Pfad("frei.par"))
         doc.Save()
         doc.Close(False)

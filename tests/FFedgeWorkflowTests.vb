@@ -60,21 +60,40 @@ Partial Public Class FFedgeTests
     <Fact>
     Public Sub ZurPruefungGebenSetztPrueferUndDatumUndSchicktDieMail()
         Using smtp = netDumbster.smtp.Configuration.Configure().WithAddress(Net.IPAddress.Loopback).WithRandomPort().Build()
-            FFedge.DB.Config.AsInteger(ConfigItem.UserGroup) = 2
-            FFedge.DB.Config.AsString(ConfigItem.EMail) = "pruefer@vm.example"
+            ' Another user is a reviewer, as FFprep's configuration stores it.
+            Dim c As New ConfigClass
+            c.Load(Nothing)
+            c.AsInteger(ConfigItem.UserGroup, "pruefer1") = UserGroup.Prueferberechtigte
+            c.AsString(ConfigItem.EMail, "pruefer1") = "pruefer1@example.org"
+            c.Save(_Dlm)
+            FFedge.DB.isDataAvailable(True)
+            FFedge.DB.Config.AsInteger(ConfigItem.UserGroup) = 1
             FFedge.DB.Config.AsString(ConfigItem.EmailAbsender) = "ffedge@vm.example"
             FFedge.DB.Config.AsString(ConfigItem.smtpServer) = "127.0.0.1:" & smtp.Configuration.Port
             Datei("pruef.par", "[PropertySet SummaryInformation]", "Title|2|String|Pruef")
             Dim doc = App.Documents.Open(Pfad("pruef.par"))
-            WfAntwort(Of FFedge.PrueferForm)(Sub(f) f.AcceptButton.PerformClick())
+            WfAntwort(Of FFedge.PrueferForm)(Sub(f)
+                                                 Dim liste = f.Controls.Find("ComboboxName", True).OfType(Of ComboBox).Single()
+                                                 liste.SelectedIndex = liste.Items.IndexOf("pruefer1")
+                                                 f.AcceptButton.PerformClick()
+                                             End Sub)
             WfAntwort(Of FFedge.E_Mail)(Sub(f) f.Controls.OfType(Of Button).First(Function(b) b.Text = "Senden").PerformClick())
             Assert.Equal("Zur Prüfung geben an...", WfSenden(10))
             Assert.Equal(DocumentStatus.igStatusInReview, doc.Status)
-            Assert.Equal(_Dlm.LoginName, doc.Properties.Item("Custom").Item("geprueftvon").Value)
-            Assert.Equal(Today, CDate(doc.Properties.Item("Custom").Item("GeprueftAm").Value).Date)
+            Assert.Equal("pruefer1", doc.Properties.Item("Custom").Item("DLM_geprueftvon").Value)
+            Assert.Equal(Today, CDate(doc.Properties.Item("Custom").Item("DLM_GeprueftAm").Value).Date)
             Dim mail = smtp.ReceivedEmail.Single()
-            Assert.Equal("pruefer@vm.example", mail.ToAddresses.Single().Address)
+            Assert.Equal("pruefer1@example.org", mail.ToAddresses.Single().Address)
             Assert.Equal("Zur Prüfung: pruef.par", mail.Subject)
+            ' Disconnecting keeps what another program stored meanwhile for another user.
+            c.AsString(ConfigItem.EMail, "pruefer1") = "pruefer1@example.com"
+            c.Save(_Dlm)
+            For Each i In {ConfigItem.UserGroup, ConfigItem.EmailAbsender, ConfigItem.smtpServer, ConfigItem.WatchFolder}
+                FFedge.DB.Config.Unset(i, Nothing)
+            Next
+            CType(Addin, ISolidEdgeAddIn).OnDisconnection(SeDisconnectMode.seDisconnectAtQuit)
+            c.Load(Nothing)
+            Assert.Equal("pruefer1@example.com", c.AsString(ConfigItem.EMail, "pruefer1"))
         End Using
     End Sub
 
@@ -89,8 +108,8 @@ Partial Public Class FFedgeTests
                                           End Sub)
         WfSenden(11)
         Dim props = doc.Properties.Item("Custom")
-        Assert.Equal("3", props.Item("Statusnummer").Value)
-        Assert.Equal(_Dlm.UserName, props.Item("geprueftvon").Value)
+        Assert.Equal("3", props.Item("DLM_Statusnummer").Value)
+        Assert.Equal(_Dlm.UserName, props.Item("DLM_geprueftvon").Value)
         Assert.Equal("3", Wert("SELECT Statusnummer FROM " & Tables(0).Name, Pfad("frei11.par")))
         Assert.Equal(Today, CDate(Wert("SELECT GeprueftAm FROM " & Tables(0).Name, Pfad("frei11.par"))).Date)
     End Sub
@@ -109,7 +128,7 @@ Partial Public Class FFedgeTests
         Dim doc = App.ActiveDocument
         Assert.Equal(Pfad("rev-A.par"), doc.FullName)
         Assert.Equal("A", doc.Properties.Item("ProjectInformation").Item("Revision").Value)
-        Assert.Equal("Bohrung neu", doc.Properties.Item("Custom").Item("REVISIONSBESCHREIBUNG").Value)
+        Assert.Equal("Bohrung neu", doc.Properties.Item("Custom").Item("DLM_REVISIONSBESCHREIBUNG").Value)
         Assert.Contains("Revision|2|String|A", IO.File.ReadAllText(Pfad("rev-A.par")))
         Assert.Equal("A", Wert("SELECT " & DFN(FieldIDs.RevBez) & " FROM " & Tables(0).Name, Pfad("rev-A.par")))
         Assert.True(Offen(Pfad("rev-A.par")))

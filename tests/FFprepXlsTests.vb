@@ -231,7 +231,7 @@ Public Class FFprepXlsTests
         Dim daten As String = Path.Combine(_Dir, "Daten")
         Directory.CreateDirectory(Path.Combine(daten, "Teile"))
         For Each f As String In {Path.Combine(daten, "Teile", "welle.par"), Path.Combine(daten, "plan.dft")}
-            File.WriteAllText(f, "[PropertySet Custom]" & vbLf & "Prüfbemerkung|2|String|alt" & vbLf)
+            File.WriteAllText(f, "[PropertySet Custom]" & vbLf & "DLM_Prüfbemerkung|2|String|alt" & vbLf)
         Next
         Dim zeile = Function(name As String, datum As Object, bemerkung As String, status As String, ordner As String)
                         Dim z(26) As Object
@@ -244,10 +244,10 @@ Public Class FFprepXlsTests
         Klick("btnAufbereitung_Click", datei, daten)
         Dim ps As New SolidEdgeFileProperties.PropertySets
         ps.Open(Path.Combine(daten, "Teile", "welle.par"), True)
-        Assert.Equal({3, #3/1/2024#, "geprüft"}, {ps("Custom")("Statusmerkmale").Value, ps("Custom")("GeprueftAm").Value, ps("Custom")("Prüfbemerkung").Value})
+        Assert.Equal({3, #3/1/2024#, "geprüft"}, {ps("Custom")("DLM_Statusmerkmale").Value, ps("Custom")("DLM_GeprueftAm").Value, ps("Custom")("DLM_Prüfbemerkung").Value})
         ps.Open(Path.Combine(daten, "plan.dft"), True)
-        Assert.Equal({1, ""}, {ps("Custom")("Statusmerkmale").Value, ps("Custom")("Prüfbemerkung").Value})
-        Assert.True(CDate(ps("Custom")("GeprueftAm").Value) >= vorher)
+        Assert.Equal({1, ""}, {ps("Custom")("DLM_Statusmerkmale").Value, ps("Custom")("DLM_Prüfbemerkung").Value})
+        Assert.True(CDate(ps("Custom")("DLM_GeprueftAm").Value) >= vorher)
         Assert.StartsWith("Aufbereitet: Aufbereitet", _Boxen.Single)
     End Sub
 End Class

@@ -33,7 +33,7 @@ Friend Module DB
             DatenDa = False
             Try
                 GlobalDLM.ServerName = Configuration.SQLServerNameOfRegistry
-                Config.Load(GlobalDLM.LoginName)
+                Config.Load(GlobalDLM.LoginName, True)
                 trans = Config.trans
                 KatAssemb = Tabelle("SELECT * FROM " & DLM.Tables(DLM.TableName.KategorieBaugruppen).Name)
                 KatPart = Tabelle("SELECT * FROM " & DLM.Tables(DLM.TableName.KategorieBauteile).Name)

@@ -1282,7 +1282,7 @@ Partial Friend Class FFDocument
                 Gewicht = 0
 
             Case SolidEdgeFramework.DocumentTypeConstants.igWeldmentDocument
-                Call getGewichtWeldmentDocument(SEDoc)
+                Gewicht = getGewichtWeldmentDocument(SEDoc)
 
             Case SolidEdgeFramework.DocumentTypeConstants.igWeldmentAssemblyDocument
                 Gewicht = getGewichtAssemblyDocument(SEDoc)

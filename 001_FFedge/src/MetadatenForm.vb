@@ -323,7 +323,7 @@ Partial Friend Class MetadatenForm
 
             'Wenn keine Aliase eingetragen sind, aus dem Dokument holen
             If cbAliasA.Text.Length + cbAliasB.Text.Length + cbAliasC.Text.Length + cbAliasD.Text.Length + cbAliasE.Text.Length + cbAliasF.Text.Length + cbAliasG.Text.Length = 0 Then
-                If value(DLM.FieldIDs.Dok_alias_E).isSet Then
+                If value(DLM.FieldIDs.KategorisierungsCode).isSet Then
                     Dim aliase As String() = getAliase(value)
                     If Not aliase Is Nothing Then
                         ' getAliase must return at least seven entries, or this throws.

@@ -96,7 +96,7 @@ Public Class DNbyPropertiesSetup
         If DialogResult = DialogResult.OK Then
             Dim cols As New List(Of DNColumnConfig)
             For Each r As DataGridViewRow In dgv.Rows
-                If r.IsNewRow OrElse r.Cells(0).Value Is Nothing Then Continue For
+                If r.IsNewRow OrElse Namen.IndexOf(CStr(r.Cells(0).Value)) < 0 Then Continue For
                 cols.Add(New DNColumnConfig With {.DBFieldID = Felder(Namen.IndexOf(CStr(r.Cells(0).Value))),
                     .Visible = CBool(If(r.Cells(1).Value, False)), .Value = CStr(If(r.Cells(2).Value, ""))})
             Next

@@ -11,9 +11,9 @@
 '   but then the add-in finds no FastFinderCommons.dll beside the process image.)
 '   -addin defaults to FFedge.dll beside the host, -version to 110.0, -templates (template folder,
 '   with materials.txt) to the host's folder.
-'   script: open <file> | activate <file> | save | close | buttons | command <id> | send <id> | inplace | quit
-'   (send: a command also without its button; the licence is refused here, so the add-in registers none
-'   and tries of its commands start behind that check)
+'   script: open <file> | activate <file> | save | close | buttons | command <id> | inplace | quit
+'   (command: only the command of a registered button; the licence is refused here, so the add-in
+'   registers none and tries of its commands start behind that check, in the tests)
 '   Without a script the commands are read from stdin, one a line. -auto closes each dialog the
 '   add-in shows after printing its title (it stands in for the user at the screen).
 Imports SolidEdgeFramework
@@ -54,7 +54,7 @@ Module Host
             Dim i = 0
             While i < skript.Count AndAlso Not App.HasQuit
                 Dim befehl = skript(i)
-                Dim mitArg = {"open", "activate", "command", "send"}.Contains(befehl) AndAlso i + 1 < skript.Count
+                Dim mitArg = {"open", "activate", "command"}.Contains(befehl) AndAlso i + 1 < skript.Count
                 Dim arg = If(mitArg, skript(i + 1), "")
                 i += If(mitArg, 2, 1)
                 Ausfuehren(befehl, arg)
@@ -85,7 +85,7 @@ Module Host
                     Dim teil = App.CreateInPlacePart()
                     Console.WriteLine(If(teil Is Nothing, "kein Teil angelegt", "Teil angelegt: " & teil.FullName))
                 Case "buttons" : Schaltflaechen()
-                Case "command", "send" : Senden(CInt(arg), befehl = "send")
+                Case "command" : Senden(CInt(arg))
                 Case "quit" : App.Quit()
                 Case Else : Console.WriteLine("unbekannter Befehl")
             End Select
@@ -139,14 +139,13 @@ Module Host
         Next
     End Sub
 
-    Private Sub Senden(id As Integer, ohneKnopf As Boolean)
+    Private Sub Senden(id As Integer)
         Dim text As String = Nothing
-        If Not ohneKnopf AndAlso Not Knoepfe().Any(Function(b) b.CommandID = id) Then
+        If Not Knoepfe().Any(Function(b) b.CommandID = id) Then
             Console.WriteLine("keine Schaltfläche für Befehl {0}", id)
         ElseIf Not Zustand(id, text) Then
             Console.WriteLine("Befehl {0} ({1}) ist inaktiv", id, text)
         Else
-            If ohneKnopf Then Console.WriteLine("Befehl {0} ({1})", id, text)
             For Each s In Aufsatz.ConnectionPoint.Sinks
                 s.OnCommand(id)
             Next
