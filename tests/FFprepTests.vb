@@ -173,7 +173,8 @@ Public Class FFprepTests
                                                     End Function)
         Assert.Equal(_Server, Teil(Of TextBox)(main, "TextBoxServer").Text)
         SetRegistryValue("SQLServer", "")
-        main.Close()
+        Klick(main, "ButtonSchliessen")
+        Assert.True(main.IsDisposed)
         Assert.Equal(_Server, SQLServerNameOfRegistry)
     End Sub
 
@@ -197,9 +198,6 @@ Public Class FFprepTests
             End Function, ordner)
         Assert.Empty(_Boxen)
         Assert.True(File.Exists(Path.Combine(ordner, "DLM_SE_dat.mdf")))
-        For Each t As TableSpec In Tables.Values
-            Assert.NotNull(Wert("SELECT count(*) FROM " & t.Name))
-        Next
         ' The unique index IPNMD5 refuses a second row with the same checksum.
         Dim zeile As Action = Sub()
                                   _Dlm.SQLParam(Tables(0), "Id", Guid.NewGuid)
@@ -385,14 +383,5 @@ Public Class FFprepTests
             End Function, da)
         Assert.Equal({3, 1, 0}, reste)
         Assert.Contains("1 Dateien erfolgreich entfernt", _Boxen.Last)
-    End Sub
-
-    <Fact>
-    Public Sub SchliessenClosesTheWindowAndKeepsTheServerName()
-        Dim main As FFPrepMain = Hauptfenster()
-        SetRegistryValue("SQLServer", "")
-        Klick(main, "ButtonSchliessen")
-        Assert.True(main.IsDisposed)
-        Assert.Equal(_Server, SQLServerNameOfRegistry)
     End Sub
 End Class

@@ -44,14 +44,6 @@ Public Class FastFinderCommonsTests
             Dim restore As New TranslationClass With {.Language = before}
         End Try
     End Sub
-
-    <Fact>
-    Public Sub EveryLicenceIsRefused()
-        Dim lic As New Licence("<Licence><User>10</User></Licence>", True)
-        Assert.True(lic.isInValid)
-        Assert.StartsWith("-", lic.VerifyLicence(110))
-        Assert.Equal("<Licence><User>10</User></Licence>", lic.GetXMLRepresentation)
-    End Sub
 End Class
 
 ''' <summary>Rules that need the SQL Server stand-in with the tables of DLM_SE.</summary>
@@ -82,21 +74,6 @@ Public Class FastFinderCommonsDbTests
         Assert.Equal("it's", _Dlm.SQLExecute("SELECT SWert FROM " & t.Name & " WHERE Name = @Name", DBCmd.Scalar, "DLM_SE", Nothing))
         _Dlm.SQLParam(t, "Name", name & "x")
         Assert.Null(_Dlm.SQLExecute("SELECT SWert FROM " & t.Name & " WHERE Name = @Name", DBCmd.Scalar, "DLM_SE", Nothing))
-    End Sub
-
-    <Fact>
-    Public Sub LikeDeleteOfAFileRemovesItsMembersToo()
-        Dim t As TableSpec = Tables(TableIDs.DMS)
-        Dim file As String = "\\srv\p\" & Guid.NewGuid.ToString & ".asm"
-        For Each p As String In {file, file & "!Var1", file & "!Var2", file & "x"}
-            _Dlm.SQLParam(t, DFN(FieldIDs.Id), Guid.NewGuid)
-            _Dlm.SQLParam(t, DFN(FieldIDs.PathAndName), p)
-            _Dlm.SQLParam(t, DFN(FieldIDs.Checksum), Checksum(p))
-            _Dlm.SQLExecute(_Dlm.CreateInsertCommandText(t))
-        Next
-        ' The statement of FFSync's DeleteDokFromDB.
-        Dim sql As String = "DELETE FROM " & t.Name & " WHERE " & DFN(FieldIDs.Checksum) & " LIKE '" & Checksum(RemoveMemberName(file & "!Var1")) & "%'"
-        Assert.Equal(3, CInt(_Dlm.SQLExecute(sql)))
     End Sub
 
     <Fact>

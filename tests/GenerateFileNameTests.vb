@@ -68,10 +68,12 @@ Public Class GenerateFileNameTests
     <Fact>
     Public Sub DateAndTimePassesATakenSecond()
         _Cfg.AsString(ConfigItem.Trennzeichen, "") = _Sep
-        Dim first As String = Name(2, ".psm")
-        Assert.Matches("^\d{8}" & _Sep & "\d{6}\.psm$", first)
-        Dokument(first)
-        Assert.NotEqual(first, Name(2, ".psm"))
+        ' The names of this second and the next five are taken: the first free second follows them.
+        Dim t As Date = Now
+        For i As Integer = 0 To 6
+            Dim n As String = t.AddSeconds(i).ToString("yyyyMMdd") & _Sep & t.AddSeconds(i).ToString("HHmmss") & ".psm"
+            If i < 6 Then Dokument(n) Else Assert.Equal(n, Name(2, ".psm"))
+        Next
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 Option Compare Text
 ''' <summary>
-''' Dateiname und Vorlage eines neuen Teils, das in der aktiven Baugruppe (in place) entsteht: der
-''' Name wie beim Reservieren eines ".par", im Ordner der Baugruppe.
+''' File name and template of a new part made in the active assembly (in place): the name as when a
+''' ".par" is reserved, in the assembly's folder.
 ''' </summary>
 Friend Class CreateInPlacePartForm
     Inherits CopyFilenameForm
@@ -16,7 +16,7 @@ Friend Class CreateInPlacePartForm
         Text = DB.trans.late(1093, "Neues Teil in der Baugruppe")
     End Sub
 
-    ''' <summary>Vorlage des neuen Teils; ein Muster wie "Ordner\*.*" gibt nur den Ordner zur Auswahl vor.</summary>
+    ''' <summary>Template of the new part; a pattern like "folder\*.*" only sets the folder to choose from.</summary>
     Friend Property Template As String
         Get
             Return tbTemplate.Text
@@ -26,12 +26,12 @@ Friend Class CreateInPlacePartForm
         End Set
     End Property
 
-    ''' <summary>Daten ist die Baugruppe, in der das Teil entsteht.</summary>
+    ''' <summary>Daten is the assembly the part is made in.</summary>
     Friend Overrides WriteOnly Property Daten() As FFDocument
         Set(ByVal Value As FFDocument)
             DialogResult = Windows.Forms.DialogResult.OK
             Extension = ".par"
-            ' Ohne Dateinamen-Assistent bleibt nur die Erweiterung: wie bei einem neuen Dokument "neu.par".
+            ' Without the file-name assistant only the extension is left, as for a new document "neu.par".
             If tbFilename.Text = ".par" Then tbFilename.Text = "neu.par"
             If Value.isSaved Then
                 OriginalFolder = Value.getPath

@@ -2,8 +2,8 @@ Option Compare Text
 Imports FastFinderCommons
 
 ''' <summary>
-''' Was das ganze Add-In teilt: Host, Einstellungen, Übersetzung, Lizenz, Verbindung zu DLM_SE und
-''' die Tabellen, die einmal geladen werden, dazu das Schreiben der Dokumente in die Datenbank.
+''' What the whole add-in shares: host, settings, translation, licence, the connection to DLM_SE and
+''' the tables that are loaded once, and the writing of the documents into the database.
 ''' </summary>
 Friend Module DB
 
@@ -17,15 +17,15 @@ Friend Module DB
     Friend Lizenz As Licence
     Friend MetaDaten As MetadatenForm
     Friend FirstOnConnectToEnvironment As Boolean = True
-    ''' <summary>Solange gesetzt, stempelt BeforeDocumentSave nichts (SaveAs der Revision).</summary>
+    ''' <summary>While set, BeforeDocumentSave stamps nothing (SaveAs of the revision).</summary>
     Friend noSaveAction As Boolean
     Friend KatAssemb, KatPart, KatDraft As DataTable
 
     Private DatenVersucht, DatenDa As Boolean
 
     ''' <summary>
-    ''' Verbindet beim ersten Aufruf (oder mit Neu) mit dem Server der Registry, lädt die
-    ''' Einstellungen des Benutzers und die Kategorietabellen; sagt, ob das gelungen ist.
+    ''' On the first call (or with Neu) connects to the server of the registry, loads the settings
+    ''' (the user's own and every other user's records) and the category tables; tells whether that worked.
     ''' </summary>
     Friend Function isDataAvailable(Optional ByVal Neu As Boolean = False) As Boolean
         If Neu OrElse Not DatenVersucht Then
@@ -46,7 +46,7 @@ Friend Module DB
         Return DatenDa
     End Function
 
-    ''' <summary>Liest eine Abfrage ganz in eine DataTable (die Parameter setzt der Aufrufer).</summary>
+    ''' <summary>Reads a whole query into a DataTable (the caller sets the parameters).</summary>
     Private Function Tabelle(ByVal Sql As String) As DataTable
         Dim dr As SqlClient.SqlDataReader = GlobalDLM.SQLExecute(Sql, DLM.DBCmd.Reader, "DLM_SE", Nothing)
         Dim t As New DataTable
@@ -58,7 +58,7 @@ Friend Module DB
         Return t
     End Function
 
-    ''' <summary>Die Zeilen von DLM_Schriftkopf mit diesem Namen (Schriftkopf, Pflichtfeld, Import, Export).</summary>
+    ''' <summary>The rows of DLM_Schriftkopf with this name (title block, mandatory fields, import, export).</summary>
     Friend Function fuellenEigenschaftsTabelle(ByVal Name As String) As DataTable
         Dim T As DLM.TableSpec = DLM.Tables(DLM.TableName.AttributeConfig)
         GlobalDLM.SQLParam(T, "Name", Name)
@@ -93,7 +93,7 @@ Friend Module DB
         End Select
     End Function
 
-    ''' <summary>Teile, Blechteile und Schweißteile tragen Material (Mechanical Modeling).</summary>
+    ''' <summary>Parts, sheet metal parts and weldments carry a material (Mechanical Modeling).</summary>
     Friend Function isMechanicalModelingTypeFromDocumentTypeConstants(ByVal Typ As SolidEdgeFramework.DocumentTypeConstants) As Boolean
         Return getKatTypeFromDocumentTypeConstants(Typ) = Configuration.KatType.Bauteil
     End Function
@@ -101,8 +101,8 @@ Friend Module DB
 
 #Region "Überwachte Verzeichnisse"
     ''' <summary>
-    ''' Bis zu fünf Verzeichnisebenen unter dem ersten passenden überwachten Verzeichnis, mit ""
-    ''' aufgefüllt; z.B. überwacht \\srv\cad, Datei \\srv\cad\Proj\A\x.par gibt {"Proj", "A", "", "", ""}.
+    ''' Up to five folder levels below the first matching watched folder, filled up with ""; e.g.
+    ''' watched \\srv\cad, file \\srv\cad\Proj\A\x.par gives {"Proj", "A", "", "", ""}.
     ''' </summary>
     Friend Function getEbenenUnderWatchFolder(ByVal PathToCheck As String, ByVal configWatchFolder As String) As String()
         Dim retVal() As String = {"", "", "", "", ""}
@@ -119,9 +119,9 @@ Friend Module DB
         Return retVal
     End Function
 
-    ''' <summary>Pfade in UNC- oder Laufwerksform, je nach Form der überwachten Verzeichnisse.</summary>
+    ''' <summary>Paths in UNC or drive form, as the watched folders are written.</summary>
     Public Class unc
-        ''' <summary>Der Pfad in der Form des ersten passenden überwachten Verzeichnisses, sonst "".</summary>
+        ''' <summary>The path in the form of the first matching watched folder, else "".</summary>
         Public Shared Function getWatchedPathAndName(ByVal PathToCheck As String) As String
             For Each d As String In Config.AsString(Configuration.ConfigItem.WatchFolder).Split(";"c)
                 Dim p As String = If(isUNC(d), toUNC(PathToCheck), toLocal(PathToCheck))
@@ -134,7 +134,7 @@ Friend Module DB
             Return Filename.StartsWith("\\")
         End Function
 
-        ''' <summary>Z:\p\a.par wird \\srv\cad\p\a.par, wenn Z: auf \\srv\cad verbunden ist.</summary>
+        ''' <summary>Z:\p\a.par becomes \\srv\cad\p\a.par when Z: is mapped to \\srv\cad.</summary>
         Public Shared Function toUNC(ByVal Filename As String) As String
             If isUNC(Filename) Then Return Filename
             For Each si As Scripting.Drive In New Scripting.FileSystemObject().Drives
@@ -145,7 +145,7 @@ Friend Module DB
             Return Filename
         End Function
 
-        ''' <summary>Die Umkehrung von toUNC.</summary>
+        ''' <summary>The reverse of toUNC.</summary>
         Public Shared Function toLocal(ByVal Filename As String) As String
             If Not isUNC(Filename) Then Return Filename
             For Each si As Scripting.Drive In New Scripting.FileSystemObject().Drives
@@ -159,7 +159,7 @@ Friend Module DB
 #End Region
 
 #Region "Revisionen"
-    ''' <summary>Eine Revision eines Dokuments, wie sie die Auswahl der Verwendungen zeigt.</summary>
+    ''' <summary>A revision of a document, as the choice of the used parts shows it.</summary>
     Friend Class Revision
         Public ReadOnly Name, RevBez, Filename, Anwender, Datum As String
         Public Sub New(ByVal Name As String, ByVal RevBez As String, ByVal Filename As String, ByVal Anwender As String, ByVal Datum As String)
@@ -176,7 +176,7 @@ Friend Module DB
         End Function
     End Class
 
-    ''' <summary>Ein verbautes Teil (Occurrence) oder Modell (ModelLink) mit seinen Revisionen.</summary>
+    ''' <summary>A used part (Occurrence) or model (ModelLink) with its revisions.</summary>
     Friend Class Link
         Public ReadOnly CurrentLink, Name As String
         Public ReadOnly Occurrence As Object
@@ -192,7 +192,7 @@ Friend Module DB
         End Property
     End Class
 
-    ''' <summary>Alle Dokumente der DB mit diesem Dateinamen-Feld und dieser Erweiterung.</summary>
+    ''' <summary>All documents of the database with this file-name field and this extension.</summary>
     Friend Function findRevisions(ByVal FileName As String, ByVal Extension As String) As List(Of Revision)
         Dim T0 As DLM.TableSpec = DLM.Tables(0)
         Dim F As DLM.FieldIDs() = {DLM.FieldIDs.FileName, DLM.FieldIDs.RevBez, DLM.FieldIDs.PathAndName, DLM.FieldIDs.Anwender, DLM.FieldIDs.Lastmodified}
@@ -211,8 +211,8 @@ Friend Module DB
     End Function
 
     ''' <summary>
-    ''' Die Revisionen eines Dokuments nach Revision sortiert, Zeilen 0 bis 3: Nummer, Datum, Name
-    ''' und Text; eine Spalte je Revision.
+    ''' The revisions of a document sorted by revision, rows 0 to 3: number, date, name and text;
+    ''' one column per revision.
     ''' </summary>
     Friend Function getAllRevisionsFromDB(ByVal DokuBez As String, ByVal Extension As String) As String(,)
         Dim T0 As DLM.TableSpec = DLM.Tables(0)
@@ -232,7 +232,7 @@ Friend Module DB
 #End Region
 
 #Region "Schreiben"
-    ''' <summary>Merkt einen reservierten Dateinamen für den Benutzer.</summary>
+    ''' <summary>Records a reserved file name for the user.</summary>
     Friend Sub SaveReservationToDB(ByVal PathAndName As String)
         Dim T As DLM.TableSpec = DLM.Tables(6)
         GlobalDLM.SQLParam(T, DLM.DFN(DLM.FieldIDs.PathAndName), PathAndName)
@@ -242,10 +242,9 @@ Friend Module DB
     End Sub
 
     ''' <summary>
-    ''' Schreibt das Dokument neu in DLM_SE: seine Zeile mit allen Feldern, die das FFDocument
-    ''' liefert, seine benutzerdefinierten Eigenschaften und (außer mit OhneLinks) die verbauten
-    ''' Teile einer Baugruppe bzw. die Modelle einer Zeichnung. Ein schon vorhandener Eintrag
-    ''' (gleiche Prüfsumme) behält seine Id und wird ersetzt.
+    ''' Writes the document anew into DLM_SE: its row with every field the FFDocument gives, its
+    ''' custom properties and (unless OhneLinks) the parts of an assembly or the models of a draft.
+    ''' An entry already there (same checksum) keeps its Id and is replaced.
     ''' </summary>
     Friend Sub SaveDocToDB(ByVal Doc As FFDocument, ByVal OhneLinks As Boolean)
         Dim T0 As DLM.TableSpec = DLM.Tables(0)
@@ -289,7 +288,7 @@ Friend Module DB
         If Not OhneLinks Then SaveLinksToDB(Doc.SEDocument, Id)
     End Sub
 
-    ''' <summary>Je verlinkter Datei eine Zeile mit der Anzahl ihrer Verwendungen.</summary>
+    ''' <summary>One row per linked file with the number of its uses.</summary>
     Private Sub SaveLinksToDB(ByVal SEDoc As SolidEdgeFramework.SolidEdgeDocument, ByVal Id As Guid)
         Dim Anzahl As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         Dim T As DLM.TableSpec
@@ -324,7 +323,7 @@ Friend Module DB
 #End Region
 
 #Region "Geöffnete Dateien"
-    ''' <summary>Vermerkt in DLM_SE, dass der Benutzer die Datei geöffnet hat.</summary>
+    ''' <summary>Records in DLM_SE that the user has the file open.</summary>
     Friend Sub setFileIsOpened(ByVal PathAndName As String)
         setFileIsClosed(PathAndName)
         Dim T As DLM.TableSpec = DLM.Tables(14)
@@ -343,7 +342,7 @@ Friend Module DB
                              " AND Benutzer = @Benutzer", DLM.DBCmd.NonQuery, "DLM_SE", Nothing)
     End Sub
 
-    ''' <summary>Beim Beenden: keine Datei des Benutzers ist mehr geöffnet.</summary>
+    ''' <summary>On quitting: no file of the user is open any more.</summary>
     Friend Sub setAllFilesAreClosed()
         Dim T As DLM.TableSpec = DLM.Tables(14)
         GlobalDLM.SQLParam(T, "Benutzer", GlobalDLM.UserName)

@@ -3,7 +3,7 @@ Imports FastFinderCommons
 
 Partial Friend Class FFDocument
 
-    ''' <summary>Status, wie ihn Status liefert: Solid Edge-Status bzw. DLM-Statusnummer.</summary>
+    ''' <summary>The status as Status gives it: the CAD status or the DLM status number.</summary>
     Public Enum ePkzStatus
         noManaged = 0
         inProgress = 1
@@ -11,14 +11,14 @@ Partial Friend Class FFDocument
     End Enum
 
     Partial Public Class SEPropType
-        ''' <summary>Ein leeres, nicht gesetztes Feld.</summary>
+        ''' <summary>An empty field that is not set.</summary>
         Public Sub New(ByVal fid As DLM.FieldIDs)
             _s = ""
             _fid = fid
         End Sub
     End Class
 
-    ''' <summary>Dasselbe wie die Standardeigenschaft Me(fid).</summary>
+    ''' <summary>The same as the default property Me(fid).</summary>
     Public Property Item(ByVal fid As DLM.FieldIDs) As SEPropType
         Get
             Return Me(fid)
@@ -28,14 +28,13 @@ Partial Friend Class FFDocument
         End Set
     End Property
 
-    ''' <summary>Das Feld zu einer FieldID, unter welchem ihrer gleichwertigen Namen auch immer.</summary>
+    ''' <summary>The field of a FieldID, under whichever of its equal names.</summary>
     Public Function FieldBySynID(ByVal fid As DLM.FieldIDs) As SEPropType
         Return Me(fid)
     End Function
 
     ''' <summary>
-    ''' Schreibt eine Eigenschaft des Satzes SetName, nach Name (eine fehlende wird angelegt) oder
-    ''' nach ID.
+    ''' Writes a property of the set SetName, by name (a missing one is created) or by ID.
     ''' </summary>
     Private Sub setProperty(ByVal SetName As String, ByVal IDName As Object, ByVal Value As Object, ByVal ByName As Boolean)
         Dim SEProperties As SolidEdgeFramework.Properties = _SEDocument.Properties.Item(SetName)

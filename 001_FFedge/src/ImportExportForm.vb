@@ -378,7 +378,7 @@ Friend Class ImportExportForm
         Dim wherexls As String = "WHERE "
 
         For Each feld As KeyValuePair(Of [String], [String]) In Index
-            wherexls = wherexls & If(wherexls = "WHERE ", "", " AND ") & "[" & feld.Key & "] = ?"
+            wherexls = wherexls & "[" & feld.Key & "] = ?"
             myCmd.Parameters.AddWithValue("?", If(feld.Value, ""))
         Next
 

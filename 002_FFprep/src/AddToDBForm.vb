@@ -1039,7 +1039,11 @@ Public Class AddToDBForm
         Dim Selection As ArrayList = frm.Execute(AddErrorFiles, _
                 Config.firstWatchFolder(), trans)
         ' The files the form hands back for another try go back to the selection page.
-        If Selection IsNot Nothing Then SelectedFilesList.Clear() : SelectedFilesList.AddRange(Selection) : IsFinished = PageSelectFiles
+        If Selection IsNot Nothing Then
+            SelectedFilesList.Clear()
+            SelectedFilesList.AddRange(Selection)
+            IsFinished = PageSelectFiles
+        End If
         AddedFilesChanged()
     End Sub
 

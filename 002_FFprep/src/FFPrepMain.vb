@@ -101,7 +101,10 @@ Public Class FFPrepMain
         If Not theDLM Is Nothing Then
             ' The configuration (ConfigClass.Load) is read from the server kept in the registry, so
             ' the name is kept there as soon as the connection stands.
-            If Not theDLM.ServerName Is Nothing Then TextBoxServer.Text = theDLM.ServerName : Configuration.SQLServerNameOfRegistry = theDLM.ServerName
+            If Not theDLM.ServerName Is Nothing Then
+                TextBoxServer.Text = theDLM.ServerName
+                Configuration.SQLServerNameOfRegistry = theDLM.ServerName
+            End If
             If theDLM.IsSysAdmin Then IsAdmin = theDLM.IsSysAdmin
         End If
 

@@ -82,10 +82,6 @@ Namespace CadFileFormat
             Return l
         End Function
 
-        Public Sub RemoveSection(name As String)
-            Sections.RemoveAll(Function(s) s.Key = name)
-        End Sub
-
         ''' <summary>Splits a line into at most count fields; missing fields are "".</summary>
         Public Shared Function Fields(line As String, count As Integer) As String()
             Dim f = line.Split({"|"c}, count)
