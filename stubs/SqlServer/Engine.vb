@@ -244,10 +244,6 @@ Public Module Engine
             If Q(Master, "SELECT 1 FROM syslogins WHERE name=@0", login).Count = 0 Then Return "NULL"
             Return If(role = "sysadmin" AndAlso IsSa(login), "1", "0")
         End Function, IC)
-        st = Regex.Replace(st, "\bSUSER_S?NAME\s*\(\s*\)|\bSYSTEM_USER\b", Function(m) NewLit(lits, s.Login), IC)
-        st = Regex.Replace(st, "\bDB_NAME\s*\(\s*\)", Function(m) NewLit(lits, s.Db), IC)
-        st = Regex.Replace(st, "@@VERSION\b", Function(m) NewLit(lits, "Microsoft SQL Server 15.0.2000 (stand-in over SQLite " & Master.ServerVersion & ")"), IC)
-        st = Regex.Replace(st, "@@IDENTITY\b|\bSCOPE_IDENTITY\s*\(\s*\)", "last_insert_rowid()", IC)
         ' db.dbo.name, db..name and dbo.name: the current database needs no prefix, master is attached as "master".
         Return Regex.Replace(st, "(?:(""[^""]+""|\b\w+)\s*\.\s*)?(?:""dbo""|\bdbo)\s*\.\s*|(""[^""]+""|\b\w+)\s*\.\.\s*", Function(m)
             Dim db = Unq(m.Groups(1).Value & m.Groups(2).Value)
@@ -271,18 +267,18 @@ Public Module Engine
             UseDb(s, g(1))
         ElseIf Mt(st, "CREATE DATABASE {N}(.*)", m) Then
             CreateDb(s, g(1), Regex.Matches(m.Groups(2).Value, "FILENAME\s*=\s*(\x01\d+\x02)", IC).Cast(Of Match).Select(Function(x) Lit(lits, x.Groups(1).Value)).ToList())
-        ElseIf Mt(st, "ALTER DATABASE {N} SET (SINGLE_USER|MULTI_USER)( WITH ROLLBACK IMMEDIATE)?", m) Then
+        ElseIf Mt(st, "ALTER DATABASE {N} SET SINGLE_USER( WITH ROLLBACK IMMEDIATE)?", m) Then
             Dim db = g(1), others = Sessions.Where(Function(o) o IsNot s AndAlso Same(db, o.Db)).ToList()
             If Q(Master, "SELECT 1 FROM sysdatabases WHERE name=@0", db).Count = 0 OrElse UserOf(s.Login, db) <> "dbo" Then
                 Throw New SqlErr(5011, "User does not have permission to alter database '" & db & "', the database does not exist, or the database is not in a state that allows access checks.", 14)
             End If
-            If Not m.Groups(2).Value.ToUpper().Contains("MULTI") AndAlso others.Count > 0 Then
-                If Not m.Groups(3).Value.ToUpper().Contains("ROLLBACK") Then Throw New SqlErr(5061, "ALTER DATABASE failed because a lock could not be placed on database '" & db & "'. Try again later.")
+            If others.Count > 0 Then
+                If Not m.Groups(2).Success Then Throw New SqlErr(5061, "ALTER DATABASE failed because a lock could not be placed on database '" & db & "'. Try again later.")
                 For Each o In others ' ROLLBACK IMMEDIATE: the other sessions are disconnected
                     Sessions.Remove(o) : o.Db = Nothing : o.Client.LingerState = New Net.Sockets.LingerOption(True, 0) : o.Client.Close()
                 Next
             End If
-            Run(Master, "UPDATE sysdatabases SET mode=@1 WHERE name=@0", db, If(m.Groups(2).Value.ToUpper().StartsWith("MULTI"), 0, 1))
+            Run(Master, "UPDATE sysdatabases SET mode=1 WHERE name=@0", db)
         ElseIf Mt(st, "DROP DATABASE {N}", m) Then
             DropDb(s, g(1))
         ElseIf Mt(st, "CREATE LOGIN {N} (?:WITH PASSWORD\s*=\s*{L}.*|FROM WINDOWS.*)", m) Then
@@ -292,45 +288,39 @@ Public Module Engine
         ElseIf Mt(st, "DROP LOGIN {N}", m) Then
             NeedSa(s)
             If Run(Master, "DELETE FROM syslogins WHERE name=@0", g(1)) = 0 Then Throw New SqlErr(15151, "Cannot drop the login '" & g(1) & "', because it does not exist or you do not have permission.")
-        ElseIf Mt(st, "CREATE USER {N}(?: (?:FOR|FROM) LOGIN {N}| (WITHOUT) LOGIN)?(?: WITH .*)?", m) Then
+        ElseIf Mt(st, "CREATE USER {N}(?: (?:FOR|FROM) LOGIN {N})?(?: WITH .*)?", m) Then
             NeedOwner(s, "CREATE USER")
             Dim login = If(m.Groups(2).Success, g(2), g(1))
             If PrincipalExists(s.Db, g(1)) Then Throw New SqlErr(15023, "User, group, or role '" & g(1) & "' already exists in the current database.")
-            If Not m.Groups(3).Success Then
-                If Q(Master, "SELECT 1 FROM syslogins WHERE name=@0", login).Count = 0 Then Throw New SqlErr(15007, "'" & login & "' is not a valid login or you do not have permission.")
-                If Q(Master, "SELECT 1 FROM sysprincipals WHERE db=@0 AND login=@1 UNION SELECT 1 FROM sysdatabases WHERE name=@0 AND sid=@1", s.Db, login).Count > 0 Then
-                    Throw New SqlErr(15063, "The login already has an account under a different user name.")
-                End If
+            If Q(Master, "SELECT 1 FROM syslogins WHERE name=@0", login).Count = 0 Then Throw New SqlErr(15007, "'" & login & "' is not a valid login or you do not have permission.")
+            If Q(Master, "SELECT 1 FROM sysprincipals WHERE db=@0 AND login=@1 UNION SELECT 1 FROM sysdatabases WHERE name=@0 AND sid=@1", s.Db, login).Count > 0 Then
+                Throw New SqlErr(15063, "The login already has an account under a different user name.")
             End If
-            Run(Master, "INSERT INTO sysprincipals(db, name, type, login) VALUES (@0, @1, 'U', @2)", s.Db, g(1), If(m.Groups(3).Success, Nothing, login))
-        ElseIf Mt(st, "DROP (USER|ROLE) {N}", m) Then
-            NeedOwner(s, "DROP " & m.Groups(1).Value.ToUpper())
-            Dim t = m.Groups(1).Value.ToUpper().Substring(0, 1)
-            If Not PrincipalExists(s.Db, g(2), t) OrElse g(2).ToLower() = "dbo" OrElse FixedRoles.Contains(g(2).ToLower()) Then Throw New SqlErr(15151, "Cannot drop the " & m.Groups(1).Value.ToLower() & " '" & g(2) & "', because it does not exist or you do not have permission.")
-            If t = "R" AndAlso Q(Master, "SELECT 1 FROM sysrolemembers WHERE db=@0 AND role=@1", s.Db, g(2)).Count > 0 Then Throw New SqlErr(15144, "The role has members. It must be empty before it can be dropped.")
-            Run(Master, "DELETE FROM sysprincipals WHERE db=@0 AND name=@1; DELETE FROM sysrolemembers WHERE db=@0 AND member=@1; DELETE FROM syspermissions WHERE db=@0 AND grantee=@1", s.Db, g(2))
-        ElseIf Mt(st, "CREATE ROLE {N}(?: AUTHORIZATION {N})?", m) Then
+            Run(Master, "INSERT INTO sysprincipals(db, name, type, login) VALUES (@0, @1, 'U', @2)", s.Db, g(1), login)
+        ElseIf Mt(st, "DROP USER {N}", m) Then
+            NeedOwner(s, "DROP USER")
+            If Not PrincipalExists(s.Db, g(1), "U") OrElse g(1).ToLower() = "dbo" Then Throw New SqlErr(15151, "Cannot drop the user '" & g(1) & "', because it does not exist or you do not have permission.")
+            Run(Master, "DELETE FROM sysprincipals WHERE db=@0 AND name=@1; DELETE FROM sysrolemembers WHERE db=@0 AND member=@1; DELETE FROM syspermissions WHERE db=@0 AND grantee=@1", s.Db, g(1))
+        ElseIf Mt(st, "CREATE ROLE {N}", m) Then
             NeedOwner(s, "CREATE ROLE")
             If PrincipalExists(s.Db, g(1)) Then Throw New SqlErr(15023, "User, group, or role '" & g(1) & "' already exists in the current database.")
             Run(Master, "INSERT INTO sysprincipals(db, name, type) VALUES (@0, @1, 'R')", s.Db, g(1))
-        ElseIf Mt(st, "(GRANT|REVOKE) (.+?) ON (?:OBJECT::)?{N} (?:TO|FROM) {N}(?: WITH GRANT OPTION)?", m) Then
-            NeedOwner(s, m.Groups(1).Value.ToUpper())
-            If Q(Conn(s.Db), "SELECT 1 FROM sqlite_master WHERE type IN ('table','view') AND name=@0 COLLATE NOCASE", g(3)).Count = 0 Then Throw New SqlErr(15151, "Cannot find the object '" & g(3) & "', because it does not exist or you do not have permission.")
-            If Not PrincipalExists(s.Db, g(4)) Then Throw New SqlErr(15151, "Cannot find the user '" & g(4) & "', because it does not exist or you do not have permission.")
-            Dim perms = m.Groups(2).Value.ToUpper().Split(","c).Select(Function(x) x.Trim()).ToList()
+        ElseIf Mt(st, "GRANT (.+?) ON {N} TO {N}", m) Then
+            NeedOwner(s, "GRANT")
+            If Q(Conn(s.Db), "SELECT 1 FROM sqlite_master WHERE type IN ('table','view') AND name=@0 COLLATE NOCASE", g(2)).Count = 0 Then Throw New SqlErr(15151, "Cannot find the object '" & g(2) & "', because it does not exist or you do not have permission.")
+            If Not PrincipalExists(s.Db, g(3)) Then Throw New SqlErr(15151, "Cannot find the user '" & g(3) & "', because it does not exist or you do not have permission.")
+            Dim perms = m.Groups(1).Value.ToUpper().Split(","c).Select(Function(x) x.Trim()).ToList()
             If perms.Contains("ALL") OrElse perms.Contains("ALL PRIVILEGES") Then perms = New List(Of String) From {"SELECT", "INSERT", "UPDATE", "DELETE", "REFERENCES"}
             For Each p In perms
                 If Not {"SELECT", "INSERT", "UPDATE", "DELETE", "REFERENCES"}.Contains(p) Then Throw New SqlErr(102, "Incorrect syntax near '" & p & "'.", 15)
-                Run(Master, If(m.Groups(1).Value.ToUpper() = "GRANT", "INSERT OR IGNORE INTO syspermissions VALUES (@0, @1, @2, @3)", "DELETE FROM syspermissions WHERE db=@0 AND permission=@1 AND object=@2 AND grantee=@3"), s.Db, p, g(3), g(4))
+                Run(Master, "INSERT OR IGNORE INTO syspermissions VALUES (@0, @1, @2, @3)", s.Db, p, g(2), g(3))
             Next
         ElseIf Mt(st, "CREATE TABLE {N} ?\((.*)\)(?: ON {N})?", m) Then
             NeedOwner(s, "CREATE TABLE")
             Dim items = SplitTop(m.Groups(2).Value)
-            Dim ident = items.Any(Function(x) Regex.IsMatch(x, "\bIDENTITY\b", IC))
             Dim defs = items.Select(Function(x)
                 If Not Regex.IsMatch(x, "^\s*(CONSTRAINT\s+\S+\s+)?(PRIMARY\s+KEY|UNIQUE|FOREIGN\s+KEY|CHECK)\b", IC) Then Return ColDef(x)
-                x = Regex.Replace(x, "\b(NON)?CLUSTERED\b", "", IC)
-                Return If(ident, Regex.Replace(x, "\bPRIMARY\s+KEY\b", "UNIQUE", IC), x)
+                Return Regex.Replace(x, "\b(NON)?CLUSTERED\b", "", IC)
                                     End Function)
             Sqlite(s, "CREATE TABLE " & m.Groups(1).Value & " (" & String.Join(", ", defs) & ")", lits, pars, r)
         ElseIf Mt(st, "ALTER TABLE {N} ADD (.*)", m) Then
@@ -347,9 +337,9 @@ Public Module Engine
             ' SQL Server names an index per table, SQLite per database: the SQLite name carries the table.
             Dim ix = Regex.Match(m.Groups(2).Value, "^(""[^""]+""|\w+)\s+ON\s+(""[^""]+""|\w+)(.*)$", IC)
             Sqlite(s, "CREATE " & m.Groups(1).Value & "INDEX " & If(ix.Success, """" & Unq(ix.Groups(2).Value) & "." & Unq(ix.Groups(1).Value) & """ ON " & ix.Groups(2).Value & ix.Groups(3).Value, m.Groups(2).Value), lits, pars, r)
-        ElseIf Mt(st, "DROP TABLE (IF EXISTS )?{N}", m) Then
+        ElseIf Mt(st, "DROP TABLE {N}", m) Then
             NeedOwner(s, "DROP TABLE")
-            If m.Groups(1).Success OrElse TableExists(s, g(2)) Then Sqlite(s, "DROP TABLE IF EXISTS " & m.Groups(2).Value, lits, pars, r) Else Throw New SqlErr(3701, "Cannot drop the table '" & g(2) & "', because it does not exist or you do not have permission.")
+            If TableExists(s, g(1)) Then Sqlite(s, "DROP TABLE " & m.Groups(1).Value, lits, pars, r) Else Throw New SqlErr(3701, "Cannot drop the table '" & g(1) & "', because it does not exist or you do not have permission.")
         ElseIf Mt(st, "(SELECT|INSERT|UPDATE|DELETE|WITH)\b.*", m) Then
             CheckDml(s, st)
             Sqlite(s, st, lits, pars, r)
@@ -371,14 +361,11 @@ Public Module Engine
     End Function
 
     ''' <summary>A column definition for SQLite: the declared SQL Server type stays (it types result sets),
-    ''' (max) becomes (-1), text types compare without regard to case, IDENTITY becomes the rowid.</summary>
+    ''' (max) becomes (-1), text types compare without regard to case.</summary>
     Private Function ColDef(d As String) As String
         Dim m = Regex.Match(d, "^\s*(""[^""]+""|[\w#$@]+)\s+(\w+)(\s*\(\s*\w+\s*(?:,\s*\d+\s*)?\))?(.*)$", IC)
         If Not m.Success Then Throw New SqlErr(102, "Incorrect syntax near '" & d.Trim() & "'.", 15)
         Dim rest = Regex.Replace(m.Groups(4).Value, "\b(NON)?CLUSTERED\b|\bROWGUIDCOL\b|\bCOLLATE\s+\w+", "", IC)
-        If Regex.IsMatch(rest, "\bIDENTITY\b", IC) Then
-            Return m.Groups(1).Value & " INTEGER PRIMARY KEY AUTOINCREMENT" & Regex.Replace(rest, "\bIDENTITY\s*(\(\s*-?\d+\s*,\s*-?\d+\s*\))?|\bPRIMARY\s+KEY\b", "", IC)
-        End If
         If Regex.IsMatch(m.Groups(2).Value, "char|text|uniqueidentifier|sysname|xml", IC) Then rest = " COLLATE NOCASE" & rest
         Return m.Groups(1).Value & " " & m.Groups(2).Value & Regex.Replace(m.Groups(3).Value, "\bmax\b", "-1", IC) & rest
     End Function
@@ -407,17 +394,8 @@ Public Module Engine
 
     ''' <summary>Runs one statement on SQLite after the T-SQL rewrites; rows are read whole.</summary>
     Private Sub Sqlite(s As Session, st As String, lits As List(Of String), pars As Dictionary(Of String, Object), r As Result)
-        Dim lim As String = Nothing
-        st = Regex.Replace(st, "^(SELECT\s+(?:DISTINCT\s+)?)TOP\s*\(?\s*(\d+|@\w+)\s*\)?\s*(?!PERCENT)", Function(m)
-            lim = m.Groups(2).Value
-            Return m.Groups(1).Value
-        End Function, IC)
-        st = Regex.Replace(st, "\bGETDATE\s*\(\s*\)|\bCURRENT_TIMESTAMP\b|\bSYSDATETIME\s*\(\s*\)", NowSql, IC)
-        st = Regex.Replace(st, "\bISNULL\s*\(", "IFNULL(", IC)
-        st = Regex.Replace(st, "\bLEN\s*\(", "LENGTH(", IC)
-        st = Regex.Replace(st, "\bWITH\s*\(\s*NOLOCK\s*\)", "", IC)
         st = Regex.Replace(st, "(\x01\d+\x02)\s*\+(?!\s*\d)|\+\s*(?=\x01)", Function(m) If(m.Groups(1).Success, m.Groups(1).Value & " ||", "|| "))
-        st = Unlit(st, lits) & If(lim Is Nothing, "", " LIMIT " & lim)
+        st = Unlit(st, lits)
         Dim c = Conn(s.Db)
         Try
             Using k = c.CreateCommand()
