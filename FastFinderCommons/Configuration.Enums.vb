@@ -6,15 +6,15 @@ Partial Public Module Configuration
         Language = 1
         VersionSchema = 2
         KategorienExportPath = 3
-        UserGroup = 4 : KI_UserGroup = 4 : Benutzergruppe = 4 : Pruefer = 4
-        AnwenderPermissions = 5 : AnwenderRechte = 5
-        PrueferPermissions = 6 : PrueferRechte = 6
+        UserGroup = 4
+        AnwenderPermissions = 5
+        PrueferPermissions = 6
         ViewerPermissions = 7
-        WatchedFolderList = 8 : WatchFolder = 8 : WatchedFolderWordProcessor = 8 : FFPrepWatchFolder = 8 : WatchDirs = 8
+        WatchedFolderList = 8 : WatchFolder = 8
         KategorieListe = 9 : Kategorien = 9
         SchlagwortListe = 10 : Stichwoerter = 10
-        UserAlias = 11 : [Alias] = 11
-        LicenceLocation = 12 : LizenzPfad = 12
+        UserAlias = 11
+        LicenceLocation = 12
         Licence = 13
         LizenzKey = 14
         LizenzUserDatum = 15
@@ -24,56 +24,56 @@ Partial Public Module Configuration
         ModifiedFieldNames = 19
         DateinamenSpalten = 20
         ' The custom-property names of the columns DFN(47) to DFN(56).
-        SQLBriefDokArt = 30 : SummaryStatus = 30
-        SQLErsteller = 31 : Summary1 = 31
-        SQLAenderer = 32 : Summary2 = 32
-        SQLFreigabestatus = 33 : Summary3 = 33
-        SQLThemengebiet = 34 : Summary4 = 34
-        SQLProjektnummer = 35 : Number1 = 35
-        SQLProjektname = 36 : Number2 = 36
-        SQLGruppe = 37 : Date1 = 37
-        SQLKunde = 38 : Date2 = 38
-        SQLKategorie = 39 : OkFlag = 39
-        DoSearchDocs = 40 : Office = 40
-        DoSearchImages = 41 : Graph = 41
-        DoSearchOthers = 42 : PDF = 42
-        OfficeExtensions = 43 : SearchDocs = 43
-        GraphExtensions = 44 : SearchImages = 44
-        PDFExtensions = 45 : SearchOthers = 45
-        TextDerRevision = 46 : KI_RevBaseIndex = 46
-        SERevDelim = 47 : KI_RevTrennZchn = 47
-        RevAutoNeueDatei = 48 : KI_AssiForName = 48
-        SyncRevision = 49 : KI_UseBenName = 49
-        RevBezPrefix = 50 : KI_RevBezPrefix = 50
-        RevBezSuffix = 51 : KI_RevBezPostfix = 51
-        RevDateFormat1Prefix = 52 : KI_RevDatumPrefix = 52
-        RevDateFormat1Suffix = 53 : KI_RevDatumPostfix = 53
-        RevisionvonPrefix = 54 : KI_RevNamePrefix = 54
-        RevisionvonSuffix = 55 : KI_RevNamePostfix = 55
-        RevDescPrefix = 56 : KI_RevTextPrefix = 56
-        RevDescSuffix = 57 : KI_RevTextPostfix = 57
-        RevDescMaxCount = 58 : KI_TextLength = 58
-        FreigabeVorRevision = 59 : KI_NewRevFromOldRev = 59
-        AutoUpdateDWG = 60 : KI_UseDrafts = 60
-        Pflichtfelder = 61 : KI_MandatoryFields = 61
-        SevollerSchutz = 62 : KI_UseSEStati = 62
-        KI_DruckMitKriterium = 63 : Typ = 63
+        SQLBriefDokArt = 30
+        SQLErsteller = 31
+        SQLAenderer = 32
+        SQLFreigabestatus = 33
+        SQLThemengebiet = 34
+        SQLProjektnummer = 35
+        SQLProjektname = 36
+        SQLGruppe = 37
+        SQLKunde = 38
+        SQLKategorie = 39
+        DoSearchDocs = 40
+        DoSearchImages = 41
+        DoSearchOthers = 42
+        OfficeExtensions = 43
+        GraphExtensions = 44
+        PDFExtensions = 45
+        TextDerRevision = 46
+        SERevDelim = 47
+        RevAutoNeueDatei = 48
+        SyncRevision = 49
+        RevBezPrefix = 50
+        RevBezSuffix = 51
+        RevDateFormat1Prefix = 52
+        RevDateFormat1Suffix = 53
+        RevisionvonPrefix = 54
+        RevisionvonSuffix = 55
+        RevDescPrefix = 56
+        RevDescSuffix = 57
+        RevDescMaxCount = 58
+        FreigabeVorRevision = 59
+        AutoUpdateDWG = 60
+        Pflichtfelder = 61
+        SevollerSchutz = 62
+        KI_DruckMitKriterium = 63
         Trennzeichen = 64
         RevisionvonDefault = 65
         ' Folders for new drafts (66), parts and other files (67), assemblies (68).
         OrdnerZeichnungen = 66
         OrdnerTeile = 67
         OrdnerBaugruppen = 68
-        UserFieldName01 = 70 : USERDEF_PART1 = 70 : lblUserDef2 = 70
-        UserFieldName02 = 71 : USERDEF_PART2 = 71 : lblUserDef3 = 71
-        UserFieldName03 = 72 : USERDEF_PART3 = 72 : lblUserDef4 = 72
-        UserFieldName04 = 73 : USERDEF_PART4 = 73 : lblUserDef5 = 73
-        UserFieldName05 = 74 : USERDEF_PART5 = 74 : lblUserDef6 = 74
-        UserFieldName06 = 75 : USERDEF_PART6 = 75 : lblUserDef7 = 75
-        UserFieldName07 = 76 : USERDEF_PART7 = 76 : lblUserDef8 = 76
-        UserFieldName08 = 77 : USERDEF_PART8 = 77 : lblUserDef9 = 77
-        UserFieldName09 = 78 : USERDEF_PART9 = 78 : lblUserDef10 = 78
-        UserFieldName10 = 79 : USERDEF_PART10 = 79 : lblUserDef11 = 79
+        UserFieldName01 = 70
+        UserFieldName02 = 71
+        UserFieldName03 = 72
+        UserFieldName04 = 73
+        UserFieldName05 = 74
+        UserFieldName06 = 75
+        UserFieldName07 = 76
+        UserFieldName08 = 77
+        UserFieldName09 = 78
+        UserFieldName10 = 79
         ADOMaxVerzoegerungDokW = 80
         Anwender = 81
         AppPfadFFviewer = 82
@@ -95,7 +95,7 @@ Partial Public Module Configuration
         ImportFile = 98
         InPlacePartInAsselmbly = 99
         InPlacePartInPart = 100
-        EasyDateiName = 101 : KI_UseDateinamenAssi = 101
+        EasyDateiName = 101
         KategnrSEPropertyId = 102
         KI_ArticleNr = 103
         KI_Author = 104
@@ -164,7 +164,6 @@ Partial Public Module Configuration
 
     Public Const Language As ConfigItem = ConfigItem.Language
     Public Const VersionSchema As ConfigItem = ConfigItem.VersionSchema
-    Public Const KategorienExportPath As ConfigItem = ConfigItem.KategorienExportPath
 
     ''' <summary>Stored per user with AsInteger.</summary>
     Public Enum UserGroup
@@ -176,9 +175,9 @@ Partial Public Module Configuration
 
     Public Enum KatType
         Keine = 0
-        Baugruppe = 1 : Assembly = 1 : Assembler = 1
-        Bauteil = 2 : Part = 2 : Parts = 2
-        Zeichnung = 3 : Drawing = 3 : Drafts = 3
+        Baugruppe = 1
+        Bauteil = 2
+        Zeichnung = 3
     End Enum
 
     Public Enum DeletePermission

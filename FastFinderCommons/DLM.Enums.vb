@@ -9,21 +9,21 @@ Partial Public Class DLM
         SEDateiart = 2 : DATEINAME_OHNE_ENDUNG = 2
         num_DokumentenBezeichnung = 3 : DokuBez = 3 : VorDokuBezeichnung = 3
         num_ArtikelNummer = 4 : ANr = 4
-        num_DokumentenRevision = 5 : RevBez = 5 : REVISION = 5
+        num_DokumentenRevision = 5 : RevBez = 5
         REVISIONSBESCHREIBUNG = 6 : RevText = 6 : num_RevisionsIndex = 6
         Filename = 7 : DATEINAME = 7 : Dokument = 7
-        Filetype = 8 : Extension = 8 : ENDUNG = 8 : FileExt = 8 : VorDokuErw = 8
-        PathAndName = 9 : DokumentVoll = 9
+        Filetype = 8 : FileExt = 8 : VorDokuErw = 8
+        PathAndName = 9
         Checksum = 10
-        num_DatumDerRevision = 11 : RevDatum = 11 : RevisionAm = 11
+        num_DatumDerRevision = 11 : RevDatum = 11
         RevisionVon = 12
         num_Projektname = 13 : Projekt = 13
         Creator = 14
-        num_ErstelltVon = 15 : ErstelltVon = 15 : ErstelltNameOriginal = 15
+        num_ErstelltVon = 15 : ErstelltVon = 15
         Bearbeiter = 16
-        num_ErstellungsDatum = 17 : ErstelltAm = 17 : ErstelltDatumOriginal = 17
-        CreationDate = 18 : AngelegtAm = 18
-        LastSaveDate = 19 : GeaendertAm = 19 : Lastmodified = 19
+        num_ErstellungsDatum = 17 : ErstelltAm = 17
+        CreationDate = 18
+        LastSaveDate = 19 : Lastmodified = 19
         num_Dokumententitel = 20 : Titel = 20
         num_UrsprungStichwort = 21 : Thema = 21
         num_Dokumentenverantwortlicher = 22 : Autor = 22
@@ -36,8 +36,8 @@ Partial Public Class DLM
         SEVersion = 29
         SEVersionSaved = 30
         FopStatus = 31
-        num_Stichwoerter = 32 : Stichwoerter = 32 : SCHLUESSELWOERTER = 32
-        num_Kommentare = 33 : Anmerkungen = 33 : KOMMENTAR = 33
+        num_Stichwoerter = 32 : Stichwoerter = 32
+        num_Kommentare = 33 : Anmerkungen = 33
         geprueftvon = 34 : Prüfer = 34
         GeprueftAm = 35 : Prüfdatum = 35
         Statusnummer = 36
@@ -53,20 +53,20 @@ Partial Public Class DLM
         kZeichenNummer = 46
         ' The ten configurable custom-property columns (names of the custom properties: ConfigItem 30 to 39).
         BriefDokArt = 47 : SummaryDocStatus = 47
-        Ersteller = 48 : Summary1 = 48
-        GeaendertVon = 49 : Summary2 = 49
-        Freigabestatus = 50 : Summary3 = 50
-        Themengebiet = 51 : Summary4 = 51
-        Projektnummer = 52 : Number1 = 52
-        Projektname = 53 : Number2 = 53
-        Gruppe = 54 : Date1 = 54
-        Kunde = 55 : Date2 = 55
-        Kategorie = 56 : OK = 56 : num_FirmenName = 56
-        Level0 = 57 : Ebene1 = 57
-        Level1 = 58 : Ebene2 = 58
-        Level2 = 59 : Ebene3 = 59
-        Level3 = 60 : Ebene4 = 60
-        Level4 = 61 : Ebene5 = 61
+        Ersteller = 48
+        GeaendertVon = 49
+        Freigabestatus = 50
+        Themengebiet = 51
+        Projektnummer = 52
+        Projektname = 53
+        Gruppe = 54
+        Kunde = 55
+        Kategorie = 56 : OK = 56
+        Level0 = 57
+        Level1 = 58
+        Level2 = 59
+        Level3 = 60
+        Level4 = 61
         Hauptgruppe_Nummer = 62
         Warengruppe_Nummer = 63
         Familie_Nummer = 64
@@ -75,11 +75,11 @@ Partial Public Class DLM
         KategorisierungsCode = 67
         KatBez = 68
         Dok_alias_A = 69 : AliasA = 69
-        Dok_alias_B = 70 : AliasB = 70
-        Dok_alias_C = 71 : AliasC = 71
-        Dok_alias_D = 72 : AliasD = 72
-        Dok_alias_E = 73 : AliasE = 73
-        Dok_alias_F = 74 : AliasF = 74
+        Dok_alias_B = 70
+        Dok_alias_C = 71
+        Dok_alias_D = 72
+        Dok_alias_E = 73
+        Dok_alias_F = 74
         Dok_alias_G = 75 : AliasG = 75
         GeometrieGeändert = 76
         ZuletztGeändertAmFileEDM = 77
@@ -94,14 +94,14 @@ Partial Public Class DLM
         num_HW_F = 86
         num_HW_G = 87
         num_Userdef1 = 88 : Benutz1Wert = 88
-        num_Userdef2 = 89 : Benutz2Wert = 89
-        num_Userdef3 = 90 : Benutz3Wert = 90
-        num_Userdef4 = 91 : Benutz4Wert = 91
-        num_Userdef5 = 92 : Benutz5Wert = 92
-        num_Userdef6 = 93 : Benutz6Wert = 93
-        num_Userdef7 = 94 : Benutz7Wert = 94
-        num_Userdef8 = 95 : Benutz8Wert = 95
-        num_Userdef9 = 96 : Benutz9Wert = 96
+        num_Userdef2 = 89
+        num_Userdef3 = 90
+        num_Userdef4 = 91
+        num_Userdef5 = 92
+        num_Userdef6 = 93
+        num_Userdef7 = 94
+        num_Userdef8 = 95
+        num_Userdef9 = 96
         num_Userdef10 = 97 : Benutz10Wert = 97
         Fertigung = 98
         Constructor = 99

@@ -260,7 +260,7 @@ Partial Friend Class FFDocument
                     Case DLM.FieldIDs.Filetype
                         Return New SEPropType(GetExtension, cc)
                     Case DLM.FieldIDs.Level0, DLM.FieldIDs.Level1, DLM.FieldIDs.Level2, DLM.FieldIDs.Level3, DLM.FieldIDs.Level4
-                        ' Ebene1 to Ebene5 read entries 0 to 4 of the folder levels below the
+                        ' Level0 to Level4 read entries 0 to 4 of the folder levels below the
                         ' watch folder.
                         Dim Ebenen() As String = DB.getEbenenUnderWatchFolder(getPathAndNameReal, DB.Config.AsString(FastFinderCommons.Configuration.ConfigItem.WatchedFolderList))
                         Select Case fid

@@ -57,7 +57,7 @@ Partial Friend Class MetadatenForm
 
       _FFDocument(FieldIDs.num_ReserviertFuer) = New FFDocument.SEPropType(Manager.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_ReserviertFuer))
       _FFDocument(FieldIDs.num_Zweck) = New FFDocument.SEPropType(Firma.Text, DB.Config.DokColumnByFieldID(FieldIDs.num_Zweck))
-      ' The category goes to the FirmenName field from whichever of the two controls is active.
+      ' The category goes to the Kategorie field from whichever of the two controls is active.
       If Kategories.Enabled Then
         _FFDocument(FieldIDs.Kategorie) = New FFDocument.SEPropType(Kategories.Text, DB.Config.DokColumnByFieldID(FieldIDs.Kategorie))
       Else

@@ -48,7 +48,7 @@ Partial Public Class ConfigForm
             SetDefaultUserItem(.Items.Add(""), UserGroup.Administrator)
 
             ' The loop runs over a copy of the loaded names. Entries with an empty name, or with
-            ' no KI_UserGroup set, get no row.
+            ' no UserGroup set, get no row.
             For Each UserName As String In New ArrayList(TempConfig.LoadedUsers())
                 If UserName <> "" Then
                     If TempConfig.IsSet(ConfigItem.UserGroup, UserName) Then
