@@ -354,7 +354,7 @@ Public Class AddinEventsHandler
                 End Try
 
                 Dim katStatus As String = ""
-                If newFFdoc.mayKat Then
+                If mayKat Then
                     katStatus = trans.late(746, "darf Kategorisieren!")
                 Else
                     katStatus = trans.late(747, "darf nicht Kategorisieren!")
@@ -457,6 +457,7 @@ Public Class AddinEventsHandler
                         ' must reopen the model; nothing else of the revision is done.
                         If fileAsReadOnly Then
                             theDocument.Close(False) 'close Dokument
+                            noSaveAction = False 'wieder aufheben!
                             System.IO.File.SetAttributes(oldPathAndName, IO.File.GetAttributes(oldPathAndName) And Not IO.FileAttributes.ReadOnly) 'Attribut zurücksetzen
                             MsgBox(trans.late(772, "Bitte das Modell noch einmal öffnen!"),
                                    MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, trans.late(510, "Revisionierung"))
@@ -563,6 +564,7 @@ Public Class AddinEventsHandler
                 Catch ex As Exception
                     If fileAsReadOnly Then
                         SEDocument.Close(False) 'close Dokument
+                        noSaveAction = False 'wieder aufheben!
                         System.IO.File.SetAttributes(oldPathAndNameReal, IO.File.GetAttributes(oldPathAndNameReal) And Not IO.FileAttributes.ReadOnly) 'Attribut zurücksetzen
                         MsgBox(trans.late(772, "Bitte das Modell noch einmal öffnen!"), MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, trans.late(510, "Revisionierung"))
                         Exit Sub
@@ -659,20 +661,24 @@ Public Class AddinEventsHandler
             Copydocument(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon) = New FFDocument.SEPropType(se_anwender, Config.DokColumnByFieldID(FastFinderCommons.DLM.FieldIDs.num_ErstelltVon))
 
             If newCopyForm.MarkAsInWork Then theFFdoc.SEDocument.Status = SolidEdgeFramework.DocumentStatus.igStatusInWork
-            ' A failed SaveCopyAs is only reported. The database entry for the copy is still
-            ' written and the open document is still restored.
+            ' A failed SaveCopyAs is only reported. The database entry for the copy is then not
+            ' written, but the open document is still restored.
+            Dim copySaved As Boolean = False
             Try
                 theDocument.SaveCopyAs(newCopyForm.myPathAndName)
+                copySaved = True
             Catch ex2 As Exception
                 MsgBox(newCopyForm.myPathAndName & ":" & FastFinderCommons.Configuration.neueZeile & ex2.Message, MsgBoxStyle.Critical,
                        trans.late(782, "Menü FFedge : Save or Copy!"))
             End Try
 
-            Try
-                SaveDocToDB(Copydocument, False) 'set DLM Attributes
-            Catch ex As Exception
-                Utils.ExceptionBox(trans.late(734, "Fehler beim Speichern in Datenbank"), ex)
-            End Try
+            If copySaved Then
+                Try
+                    SaveDocToDB(Copydocument, False) 'set DLM Attributes
+                Catch ex As Exception
+                    Utils.ExceptionBox(trans.late(734, "Fehler beim Speichern in Datenbank"), ex)
+                End Try
+            End If
             ' Restores the captured fields on the open document.
             theFFdoc(FastFinderCommons.DLM.FieldIDs.FileName) = fileName 'zurücksetzen
             theFFdoc(FastFinderCommons.DLM.FieldIDs.KatWort) = kat 'zurücksetzen
