@@ -42,8 +42,8 @@ Partial Public Class FFedgeTests
                                                   f.ButtonOK.PerformClick()
                                               End Sub)
         CmdSenden(9)
-        Assert.Equal(Pfad(".psm"), Clipboard.GetText())
-        _Dlm.SQLParam(Tables(6), "Name", Pfad(".psm"))
+        Assert.Equal(Pfad("neu.psm"), Clipboard.GetText())
+        _Dlm.SQLParam(Tables(6), "Name", Pfad("neu.psm"))
         Assert.Equal(_Dlm.UserName, _Dlm.SQLExecute("SELECT " & DFN(FieldIDs.Bearbeiter) & " FROM " & Tables(6).Name &
                                                     " WHERE " & DFN(FieldIDs.PathAndName) & " = @Name", DBCmd.Scalar, "DLM_SE", Nothing))
     End Sub

@@ -141,7 +141,7 @@ Friend Class CopyFilenameForm
                 GeneratedFileName = _gf.Filename
             Else
 
-                GeneratedFileName = myExtension
+                GeneratedFileName = "neu" & myExtension
 
             End If
             Select Case myExtension
