@@ -362,10 +362,12 @@ Partial Friend Class MetadatenForm
                 KatForm.KatTable = DB.KatDraft
             Case Else
                 MsgBox(trans.late(921, "Dokumente diesen Typs werden nicht kategorisiert."), MsgBoxStyle.Information)
+                KatForm.Dispose()
                 Exit Sub
         End Select
         KatForm.Document = _FFDocument
         KatForm.ShowDialog()
+        KatForm.Dispose()
         ' The labels are filled automatically only if all seven fields are empty and the document
         ' now has a categorization code. Otherwise the labels are kept, and Button4 must be used
         ' to overwrite them.
