@@ -217,7 +217,7 @@ Partial Friend Class MetadatenForm
                 ' TimeSpan counts 100 ns ticks, so the configured seconds are multiplied by
                 ' 10,000,000. For example, 5 gives 50,000,000 ticks, which is 5 seconds. A setting
                 ' of 0 cuts the list off right after the first rows.
-                Dim maxdelay As New TimeSpan(DB.Config.AsInteger(Configuration.ConfigItem.ADOMaxVerzoegerungDokW) * 10000000)
+                Dim maxdelay As New TimeSpan(DB.Config.AsInteger(Configuration.ConfigItem.ADOMaxVerzoegerungDokW) * 10000000L)
                 Dim Anfang As Date = Date.Now
                 While rdr.Read()
                     Dim NeuerEintrag As String
@@ -467,11 +467,15 @@ Partial Friend Class MetadatenForm
                     picPreview.Width = Panel2.Width
                     picPreview.Height = Panel2.Height
                     Dim bmp As System.Drawing.Bitmap = FileThumbnail.ExtractThumbNail(fi, New System.Drawing.Size(Panel2.Width, Panel2.Height))
+                    Dim altesBild As System.Drawing.Image = picPreview.Image
                     picPreview.Image = bmp
+                    If altesBild IsNot Nothing AndAlso altesBild IsNot bmp Then altesBild.Dispose()
                     picPreview.Dock = DockStyle.Fill
                 Catch ex As Exception
                     ' If thumbnail extraction fails, the preview is cleared and no error is shown.
+                    Dim altesBildFehler As System.Drawing.Image = picPreview.Image
                     picPreview.Image = Nothing
+                    If altesBildFehler IsNot Nothing Then altesBildFehler.Dispose()
                 End Try
             End If
 
