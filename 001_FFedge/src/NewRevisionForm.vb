@@ -172,7 +172,7 @@ Friend Class NewRevisionForm
         ElseIf Not OrigRevBez Is Nothing AndAlso Not OrigFilename Is Nothing AndAlso OrigRevBez.Length > 0 Then
             Dim erweiterung As String = System.IO.Path.GetExtension(OrigFilename)
             Dim basisName As String = System.IO.Path.GetFileNameWithoutExtension(OrigFilename)
-            If basisName.EndsWith(OrigRevBez) Then
+            If basisName.EndsWith(OrigRevBez) AndAlso basisName.Length > OrigRevBez.Length Then
                 ' Takes the character just before the old revision inside the base name.
                 Dim c As Char = basisName.Substring(basisName.Length - OrigRevBez.Length - 1, 1)  ' character before refbez
                 ' A character outside "0".."z", or the delimiter itself, marks the revision as a
