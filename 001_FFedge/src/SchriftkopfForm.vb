@@ -218,20 +218,23 @@ Friend Class SchriftkopfForm
     Private Function FindAllExistingTables() As String()
         Dim ret As New List(Of String)
         With DirectCast(DB.GlobalDLM.SQLExecute("SELECT DISTINCT Name FROM " & DLM.Tables(DLM.TableIDs.DLM_Schriftkopf).Name, 3, "DLM_SE", Nothing), SqlDataReader)
-            Do While .Read
-                Dim str As String = .GetString(0)
-                If str.StartsWith("Pflichtfeld") Then
-                    'nix
-                ElseIf str.StartsWith("Export") Then
-                ElseIf str.StartsWith("Import") Then
-                    'nix
-                Else
-                    ' Okay, die haben wir gefunden
-                    ret.Add(str)
-                End If
-            Loop
-            .Close()
-            DB.GlobalDLM.SQLExecute("", 6, "DLM_SE", Nothing)
+            Try
+                Do While .Read
+                    Dim str As String = .GetString(0)
+                    If str.StartsWith("Pflichtfeld") Then
+                        'nix
+                    ElseIf str.StartsWith("Export") Then
+                    ElseIf str.StartsWith("Import") Then
+                        'nix
+                    Else
+                        ' Okay, die haben wir gefunden
+                        ret.Add(str)
+                    End If
+                Loop
+            Finally
+                .Close()
+                DB.GlobalDLM.SQLExecute("", 6, "DLM_SE", Nothing)
+            End Try
         End With
         Return ret.ToArray
     End Function
@@ -692,8 +695,11 @@ Friend Class SchriftkopfForm
             End If
         End If
         xls = XLSCreateOpen(XLSFile, DictProp_Typen)
-        XLSWrite(xls, SchriftkopfIndex, DictProp_Typen, DictProps)
-        XLSClose(xls)
+        Try
+            XLSWrite(xls, SchriftkopfIndex, DictProp_Typen, DictProps)
+        Finally
+            XLSClose(xls)
+        End Try
 
         DictProp_Typen.Clear()
         DictProp_Typen.Add("Name", "char(255)")
@@ -725,50 +731,53 @@ Friend Class SchriftkopfForm
         End If
 
         xls = XLSCreateOpen(XLSFile, DictProp_Typen)
-        For Each tb As SolidEdgeFrameworkSupport.TextBox In drft.ActiveSheet.TextBoxes
-            Dim s As String = tb.Text.ToString
-            ' "Nullpunkt" is skipped case-insensitively, while the "Datum" test below uses Equals
-            ' and is case-sensitive.
-            If (s.Length > 0) And Not (s = "Nullpunkt") Then
-                Dim x, y, z As Double
+        Try
+            For Each tb As SolidEdgeFrameworkSupport.TextBox In drft.ActiveSheet.TextBoxes
+                Dim s As String = tb.Text.ToString
+                ' "Nullpunkt" is skipped case-insensitively, while the "Datum" test below uses Equals
+                ' and is case-sensitive.
+                If (s.Length > 0) And Not (s = "Nullpunkt") Then
+                    Dim x, y, z As Double
 
-                DictProps.Clear()
-                DictProps.Add("Name", System.IO.Path.GetFileNameWithoutExtension(document.Item(DLM.FieldIDs.BlattTemplate).asString))
-                If s.Equals("Datum") Then
-                    DictProps.Add("Art", "Datum")
-                ElseIf Not Props.ContainsKey(s) Then
-                    DictProps.Add("Art", "Custom")
-                Else
-                    DictProps.Add("Art", "")
+                    DictProps.Clear()
+                    DictProps.Add("Name", System.IO.Path.GetFileNameWithoutExtension(document.Item(DLM.FieldIDs.BlattTemplate).asString))
+                    If s.Equals("Datum") Then
+                        DictProps.Add("Art", "Datum")
+                    ElseIf Not Props.ContainsKey(s) Then
+                        DictProps.Add("Art", "Custom")
+                    Else
+                        DictProps.Add("Art", "")
+                    End If
+
+                    DictProps.Add("Meta", s)
+                    tb.GetOrigin(x, y, z)
+                    DictProps.Add("Anzeigen", "WAHR")
+                    ' Positions are stored relative to the "Nullpunkt" box and ×1000, the inverse of
+                    ' the /1000 used when drawing.
+                    DictProps.Add("UrsprungX", ((x - fOriginX) * 1000).ToString)
+                    DictProps.Add("UrsprungY", ((y - fOriginY) * 1000).ToString)
+                    DictProps.Add("Breite", (tb.Width * 1000).ToString)  '  Breite *1000
+                    DictProps.Add("Höhe", (tb.Height * 1000).ToString)  '  Höhe in mm
+                    DictProps.Add("AnzahlZeichen", "0")
+                    DictProps.Add("Bündigkeit", "Z") ' L, Z, R
+                    DictProps.Add("Schriftart", tb.Edit.Font.ToString)
+                    DictProps.Add("Schriftgrad", (tb.Edit.TextSize * 1000).ToString)
+                    DictProps.Add("Fett", b2t(tb.Edit.Bold))
+                    DictProps.Add("Kursiv", b2t(tb.Edit.Italic))
+                    DictProps.Add("Unterstrichen", b2t(tb.Edit.UnderLine))
+                    DictProps.Add("Farbe", "0")
+
+
+                    SchriftkopfIndex.Clear()
+                    SchriftkopfIndex.Add("Name", System.IO.Path.GetFileNameWithoutExtension(document.Item(DLM.FieldIDs.BlattTemplate).asString))
+                    SchriftkopfIndex.Add("Meta", s)
+
+                    XLSWrite(xls, SchriftkopfIndex, DictProp_Typen, DictProps)
                 End If
-
-                DictProps.Add("Meta", s)
-                tb.GetOrigin(x, y, z)
-                DictProps.Add("Anzeigen", "WAHR")
-                ' Positions are stored relative to the "Nullpunkt" box and ×1000, the inverse of
-                ' the /1000 used when drawing.
-                DictProps.Add("UrsprungX", ((x - fOriginX) * 1000).ToString)
-                DictProps.Add("UrsprungY", ((y - fOriginY) * 1000).ToString)
-                DictProps.Add("Breite", (tb.Width * 1000).ToString)  '  Breite *1000
-                DictProps.Add("Höhe", (tb.Height * 1000).ToString)  '  Höhe in mm
-                DictProps.Add("AnzahlZeichen", "0")
-                DictProps.Add("Bündigkeit", "Z") ' L, Z, R
-                DictProps.Add("Schriftart", tb.Edit.Font.ToString)
-                DictProps.Add("Schriftgrad", (tb.Edit.TextSize * 1000).ToString)
-                DictProps.Add("Fett", b2t(tb.Edit.Bold))
-                DictProps.Add("Kursiv", b2t(tb.Edit.Italic))
-                DictProps.Add("Unterstrichen", b2t(tb.Edit.UnderLine))
-                DictProps.Add("Farbe", "0")
-
-
-                SchriftkopfIndex.Clear()
-                SchriftkopfIndex.Add("Name", System.IO.Path.GetFileNameWithoutExtension(document.Item(DLM.FieldIDs.BlattTemplate).asString))
-                SchriftkopfIndex.Add("Meta", s)
-
-                XLSWrite(xls, SchriftkopfIndex, DictProp_Typen, DictProps)
-            End If
-        Next
-        XLSClose(xls)
+            Next
+        Finally
+            XLSClose(xls)
+        End Try
         Me.Close()
     End Sub
 
@@ -866,6 +875,7 @@ Friend Class SchriftkopfForm
     ''' positional, so values must be added in placeholder order.
     ''' </summary>
     Private Function XLSWrite(ByVal XLS As SXLS, ByVal Index As Dictionary(Of String, String), ByVal Items As Dictionary(Of String, String), ByVal Values As Dictionary(Of String, String)) As Boolean
+        If XLS.cmd Is Nothing Then Return False
         Dim WHERE As String = "WHERE ["
         Dim b As Boolean = True
         For Each kvp As KeyValuePair(Of String, String) In Index
@@ -972,6 +982,7 @@ Friend Class SchriftkopfForm
                 b = True
             End If
         Loop
+        tbl.Close()
 
         Debug.Unindent()
         Debug.WriteLine(Now & ": Using : " & p)
