@@ -106,7 +106,7 @@ Friend Class SelRevisionControl
         DB.trans.late(976, "Blechteil - Dateien (*.psm)|*.psm|") & _
         DB.trans.late(977, "Schweissteil - Dateien (*.pwd)|*.pwd|") & _
         DB.trans.late(978, "Solid Edge - Dateien (*.asm; *.par; *.psm; *.pwd)|*.asm; *.par; *.psm; *.pwd|") & _
-        DB.trans.late(891, "Alle Dateien (*.*)|*.*)")
+        DB.trans.late(891, "Alle Dateien (*.*)|*.*")
 
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' A chosen file becomes a revision carrying only the file name; with Sorted off it
