@@ -479,6 +479,7 @@ Public Class Addin
       End Try
 
       ' was man überall brauch
+      If DB.MetaDaten IsNot Nothing Then DB.MetaDaten.Dispose()
       DB.MetaDaten = New MetadatenForm
    End Sub
 
