@@ -30,7 +30,8 @@ Partial Public Class ConfigForm
             ' The assert checks that each list index equals the enum value of its group. GetValues
             ' returns the values in ascending order, so this holds only while UserGroup runs 0, 1,
             ' 2... without gaps or duplicates.
-            Debug.Assert(CType(.Items.Add(TempConfig.UserGroupDescription(grp)), UserGroup) = grp)
+            Dim idx As Integer = .Items.Add(TempConfig.UserGroupDescription(grp))
+            Debug.Assert(CType(idx, UserGroup) = grp)
          Next
       End With
 
