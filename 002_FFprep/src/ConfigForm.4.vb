@@ -404,7 +404,7 @@ Partial Public Class ConfigForm
         If _global Then
             s = TempConfig.AsString(CI, "")
         Else
-            s = TempConfig.AsString(CI, TempConfig.AsString(CI, tbUsername.Text))
+            s = TempConfig.AsString(CI, tbUsername.Text)
         End If
 
         If ComboBox.Items.Contains(s) Then
