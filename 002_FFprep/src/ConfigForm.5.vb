@@ -5,7 +5,7 @@ Partial Public Class ConfigForm
 
     Private Sub ColumnClick(ByVal o As Object, ByVal e As ColumnClickEventArgs) _
         Handles UserList.ColumnClick
-        If UserList.Sorting <> SortOrder.None Then
+        If UserList.Sorting = SortOrder.Descending Then
             UserList.Sorting = SortOrder.Ascending
         Else : UserList.Sorting = SortOrder.Descending
         End If
