@@ -13,6 +13,8 @@ Public Class CreateDatabaseForm
   ' Enthält die Übersetzungen
   Private trans As TranslationClass
   Private _Server As String
+  ' Fett-Schrift für die Fortschrittsanzeige, wird einmal erstellt
+  Private BoldFont As Font
 
   ''' <summary>
   ''' Erstellt die Datenbank.
@@ -112,20 +114,22 @@ Public Class CreateDatabaseForm
         End If
       End If
 
-      ' If the user declines the deletion, Cancel stays False and the wizard continues with the
-      ' existing files still in the folder.
-      If (System.IO.File.Exists(System.IO.Path.Combine(Directory, "DLM_SE_dat.mdf")) OrElse System.IO.File.Exists(System.IO.Path.Combine(Directory, "DLM_SE_log.ldf"))) _
-        AndAlso MsgBox(String.Format(trans.Late(633, "Mindestens eine der Datenbankdateien {0} und {1} existieren in dem angegebenen Ordner bereits. Sollen die Dateien unwiederruflich gelöscht werden?"), "DLM_SE_dat.mdf", "DLM_SE_log.ldf"), _
+      ' If the user declines the deletion, Cancel is set to True and the wizard stays on this page.
+      If (System.IO.File.Exists(System.IO.Path.Combine(Directory, "DLM_SE_dat.mdf")) OrElse System.IO.File.Exists(System.IO.Path.Combine(Directory, "DLM_SE_log.ldf"))) Then
+        If MsgBox(String.Format(trans.Late(633, "Mindestens eine der Datenbankdateien {0} und {1} existieren in dem angegebenen Ordner bereits. Sollen die Dateien unwiederruflich gelöscht werden?"), "DLM_SE_dat.mdf", "DLM_SE_log.ldf"), _
         MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question, trans.Late(186, "Löschen bestätigen")) = MsgBoxResult.Yes Then
-        Try
-          ' File.Delete does not throw for a missing file, so both deletes are safe when only one
-          ' of the two files exists.
-          System.IO.File.Delete(System.IO.Path.Combine(Directory, "DLM_SE_dat.mdf"))
-          System.IO.File.Delete(System.IO.Path.Combine(Directory, "DLM_SE_log.ldf"))
-        Catch ex As Exception
-          MsgBox(String.Format(trans.Late(634, "Die Dateien konnten nicht gelöscht werden. Meldung: {0}"), ex.Message))
+          Try
+            ' File.Delete does not throw for a missing file, so both deletes are safe when only one
+            ' of the two files exists.
+            System.IO.File.Delete(System.IO.Path.Combine(Directory, "DLM_SE_dat.mdf"))
+            System.IO.File.Delete(System.IO.Path.Combine(Directory, "DLM_SE_log.ldf"))
+          Catch ex As Exception
+            MsgBox(String.Format(trans.Late(634, "Die Dateien konnten nicht gelöscht werden. Meldung: {0}"), ex.Message))
+            Cancel = True
+          End Try
+        Else
           Cancel = True
-        End Try
+        End If
       End If
     End If
   End Sub
@@ -146,7 +150,7 @@ Public Class CreateDatabaseForm
   ''' than 1 to 3 only repaints.
   ''' </summary>
   Private Sub DisplayProgress(ByVal BeginNotEnd As Boolean, ByVal Stage As Integer)
-    Dim BoldFont As New Font(Me.Font, FontStyle.Bold)
+    If BoldFont Is Nothing Then BoldFont = New Font(Me.Font, FontStyle.Bold)
     Select Case Stage
       Case 1 'Datenbank anlegen
         If BeginNotEnd Then
@@ -171,16 +175,24 @@ Public Class CreateDatabaseForm
     ' progress would not show until all steps had finished.
     Me.Refresh()
   End Sub
+
+  Private Sub CreateDatabaseForm_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    If BoldFont IsNot Nothing Then
+      BoldFont.Dispose()
+      BoldFont = Nothing
+    End If
+  End Sub
 #End Region
 
   ''' <summary>
-  ''' Any exception stops the remaining steps, but the wizard still moves to the result page. Only
-  ''' the exception box signals the failure.
+  ''' Any exception stops the remaining steps, and the wizard stays on this page after the exception
+  ''' box signals the failure.
   ''' </summary>
   Private Sub CreateDatabaseForm_PageActive(ByVal Sender As Object, ByVal Page As System.Windows.Forms.TabPage) Handles Me.PageActive
     If Page Is PageProgress Then
       Me.Cursor = Cursors.WaitCursor
       Me.CanGoNext = False
+      Dim Succeeded As Boolean = False
 
       Try
         DisplayProgress(True, 1)
@@ -207,12 +219,14 @@ Public Class CreateDatabaseForm
 
         ' Alle Berechtigungsgruppen anlegen.
         CreateRoles()
+        Succeeded = True
       Catch ex As Exception
         ExceptionBox(trans.Late(635, "Unerwarterter Ausnahmefehler beim Erstellen der Datenbank."), ex)
       Finally
         Me.Cursor = Cursors.Default
-        Me.CanGoNext = True
+        Me.CanGoNext = Succeeded
       End Try
+      If Not Succeeded Then Exit Sub
 
       Me(True) = PageSuccess
       Me.CanGoPrevious = False
