@@ -87,7 +87,9 @@ Public Class ExtendedLabel
         Dim rect As New RectangleF(0, 0, Width, Height)
         ' The shared StringFormat carries the alignment, direction, wrapping and trimming settings
         ' into the drawing.
-        e.Graphics.DrawString(Text, Font, New SolidBrush(ForeColor), rect, StringFormat)
+        Using brush As New SolidBrush(ForeColor)
+            e.Graphics.DrawString(Text, Font, brush, rect, StringFormat)
+        End Using
     End Sub
 
     Protected Overrides Sub OnRightToLeftChanged(ByVal e As EventArgs)
