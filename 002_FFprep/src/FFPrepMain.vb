@@ -134,12 +134,12 @@ Public Class FFPrepMain
                     C.Load("")
                     C.AsInteger(Configuration.VersionSchema, "") = iSchemaVersion
 
-                    Dim Local_theDLM As DLM = New DLM(Configuration.SQLServerNameOfRegistry)
+                    Dim Local_theDLM As DLM = New DLM(TextBoxServer.Text)
                     C.Save(Local_theDLM)
                 Else
                     Dim sservername As String = Nothing
                     Try
-                        sservername = TextBoxServer.Text.Split(New Char() {"/"c})(0)
+                        sservername = TextBoxServer.Text.Split(New Char() {"\"c})(0)
                     Catch ex As Exception
                     End Try
                     Utils.ExceptionBox(String.Format(trans.late(994, "Um die Datenbank erstellen zu können, müssen Sie dieses Programm auf dem Rechner {0} starten"), sservername), Nothing)
@@ -396,53 +396,55 @@ Public Class FFPrepMain
 
         Dim Values As New Dictionary(Of String, String)
         Dim xlsxls As SXLS = XLSCreateOpen(FNameBlattFormat, Fields)
+        Try
+            Dim cmdtxt As String = String.Format("SELECT {0}, {1}, {2}, {3}, {4} FROM {5}",
+                "Template",
+                "Blattformat",
+                "VersatzX",
+                "VersatzY",
+                "Schriftkopftabelle",
+                DLM.Tables(DLM.TableName.Blattformat).Name)
+            Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(cmdtxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
 
-        Dim cmdtxt As String = String.Format("SELECT {0}, {1}, {2}, {3}, {4} FROM {5}",
-            "Template",
-            "Blattformat",
-            "VersatzX",
-            "VersatzY",
-            "Schriftkopftabelle",
-            DLM.Tables(DLM.TableName.Blattformat).Name)
-        Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(cmdtxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
-
-        With dr
-            Try
-                Dim Schriftkopftabelle As String = Nothing
-                Dim Template As String = Nothing
-                Dim Blattformat As String = Nothing
-                While .Read
-                    Dim VersatzX As Double = CDbl(.Item("VersatzX"))
-                    Dim VersatzY As Double = CDbl(.Item("VersatzY"))
-                    Schriftkopftabelle = .Item("Schriftkopftabelle").ToString
-                    Template = .Item("Template").ToString
-                    Blattformat = .Item("Blattformat").ToString
+            With dr
+                Try
+                    Dim Schriftkopftabelle As String = Nothing
+                    Dim Template As String = Nothing
+                    Dim Blattformat As String = Nothing
+                    While .Read
+                        Dim VersatzX As Double = CDbl(.Item("VersatzX"))
+                        Dim VersatzY As Double = CDbl(.Item("VersatzY"))
+                        Schriftkopftabelle = .Item("Schriftkopftabelle").ToString
+                        Template = .Item("Template").ToString
+                        Blattformat = .Item("Blattformat").ToString
 
 
-                    If Schriftkopftabelle IsNot Nothing Then
-                        Index.Clear()
-                        ' Template and format together form the row key, so a later database row
-                        ' with the same pair overwrites the earlier one in the file.
-                        Index.Add("Template", Template)
-                        Index.Add("Blattformat", Blattformat)
-                        Values.Clear()
-                        Values.Add("Template", Template)
-                        Values.Add("Blattformat", Blattformat)
-                        Values.Add("VersatzX", VersatzX.ToString)
-                        Values.Add("VersatzY", VersatzY.ToString)
-                        Values.Add("Schrifkopftabelle", Schriftkopftabelle)
-                        xlsxls = XLSWrite(xlsxls, Index, Fields, Values)
-                    Else
-                        Throw New Exception
-                    End If
-                End While
-            Finally
-                .Close()
-                theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
-            End Try
-        End With
+                        If Schriftkopftabelle IsNot Nothing Then
+                            Index.Clear()
+                            ' Template and format together form the row key, so a later database row
+                            ' with the same pair overwrites the earlier one in the file.
+                            Index.Add("Template", Template)
+                            Index.Add("Blattformat", Blattformat)
+                            Values.Clear()
+                            Values.Add("Template", Template)
+                            Values.Add("Blattformat", Blattformat)
+                            Values.Add("VersatzX", VersatzX.ToString)
+                            Values.Add("VersatzY", VersatzY.ToString)
+                            Values.Add("Schrifkopftabelle", Schriftkopftabelle)
+                            xlsxls = XLSWrite(xlsxls, Index, Fields, Values)
+                        Else
+                            Throw New Exception
+                        End If
+                    End While
+                Finally
+                    .Close()
+                    theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
+                End Try
+            End With
 
-        XLSClose(xlsxls)
+        Finally
+            XLSClose(xlsxls)
+        End Try
     End Sub
 
     Private Sub ButtonSchriftkopfvorlagen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonSchriftkopfvorlagen.Click
@@ -867,7 +869,7 @@ Public Class FFPrepMain
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Critical, trans.late(15, "Fehler"))
             Finally
-                reader.Close()
+                If reader IsNot Nothing Then reader.Close()
             End Try
             If iKatGruppe = Configuration.KatType.Baugruppe Then
                 MsgBox(trans.late(453, "Das Kategorienschema für Baugruppen wurde in die Tabelle eingelesen."), vbInformation, trans.late(454, "Einlesen Kategorienschema Baugruppen"))
@@ -1165,10 +1167,12 @@ Public Class FFPrepMain
                 If dt.Rows.Count > 0 Then
                     Tablename = CStr(dt.Rows(0).Item("TABLE_NAME"))
                 Else
+                    objConn.Close()
                     Return Nothing
                 End If
 
             Catch ex As Exception
+                objConn.Close()
                 Return Nothing
             End Try
         End If
@@ -1187,6 +1191,7 @@ Public Class FFPrepMain
             ' Nothing when no sheet is found or the select fails, and a failed Open throws.
             reader = objCmdSelect.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            objConn.Close()
             Return Nothing
         End Try
 
