@@ -30,7 +30,7 @@ Public Class SEProperties
         Catch ex As Exception
             ExceptionBox("", ex)
         End Try
-        AllProperties.Open(value, ro)
+        If AllProperties IsNot Nothing Then AllProperties.Open(value, ro)
         ' The custom property cache belongs to the previous file and must be rebuilt for this one.
         _CustomProperties = Nothing
     End Sub
@@ -40,7 +40,10 @@ Public Class SEProperties
             If AllProperties IsNot Nothing Then
                 ' Changes made through write and delete reach the file only here, so Save has to
                 ' come before Close.
-                AllProperties.Save()
+                Try
+                    AllProperties.Save()
+                Catch ex As Exception
+                End Try
                 AllProperties.Close()
                 While System.Runtime.InteropServices.Marshal.IsComObject(AllProperties) AndAlso System.Runtime.InteropServices.Marshal.ReleaseComObject(AllProperties) > 0
                 End While
@@ -72,6 +75,8 @@ Public Class SEProperties
                         AllProperties = New SolidEdgeFileProperties.PropertySets
                     Catch ex As Exception
                         ExceptionBox("", ex)
+                        result.Add(BaseFileName)
+                        Return result
                     End Try
                 End If
                 Dim isf As Boolean
@@ -215,9 +220,13 @@ Public Class SEProperties
             Paras = CType(AllProperties(SetName), SolidEdgeFileProperties.Properties)
             ' Parameter geht nur noch mit Name
             Try
-                ' Deletion always looks the property up through Item, for every set. A property
-                ' that is not there is ignored.
-                sp = CType(Paras.Item(IDIndex), SolidEdgeFileProperties.Property)
+                ' The custom set is looked up by name through Item, all other sets by numeric ID.
+                ' A property that is not there is ignored.
+                If SetName.Equals(DLM.SEPropertySetNames(0)) Then
+                    sp = CType(Paras.Item(IDIndex), SolidEdgeFileProperties.Property)
+                Else
+                    sp = CType(Paras.PropertyByID(CInt(IDIndex)), SolidEdgeFileProperties.Property)
+                End If
                 sp.Delete()
             Catch ex As Exception
             End Try
