@@ -19,7 +19,7 @@ Public Class SelectedFilesErrorsForm
     End If
     ' The trailing separator keeps the shortened names free of a leading backslash, e.g. base
     ' "C:\cad" turns "C:\cad\a.par" into "a.par".
-    If Not BasePath.EndsWith(System.IO.Path.DirectorySeparatorChar) Then BasePath = BasePath + System.IO.Path.DirectorySeparatorChar
+    If BasePath.Length > 0 AndAlso Not BasePath.EndsWith(System.IO.Path.DirectorySeparatorChar) Then BasePath = BasePath + System.IO.Path.DirectorySeparatorChar
 
     With ListView1
       .BeginUpdate()
