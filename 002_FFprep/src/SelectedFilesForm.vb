@@ -109,7 +109,7 @@ Public Class SelectedFilesForm
         Dim FS As New Scripting.FileSystemObject
         Dim drive As Scripting.Drive, Path As String
         For Each drive In FS.Drives
-          If Not drive.ShareName Is Nothing AndAlso Filename.ToLower.StartsWith(drive.ShareName.ToLower) Then
+          If Not String.IsNullOrEmpty(drive.ShareName) AndAlso Filename.ToLower.StartsWith(drive.ShareName.ToLower) Then
             Path = Filename.Substring(drive.ShareName.Length)
             If Path.StartsWith("\") Then
               Return drive.Path & Path
@@ -201,7 +201,8 @@ Public Class SelectedFilesForm
     If Path.StartsWith("\") Then Path = Path.Substring(1)
     ' A file directly in the watch folder yields an empty directory name. Split then gives one
     ' empty entry, so all five slots stay empty.
-    Path = System.IO.Path.GetDirectoryName(Path)
+    If Path <> "" Then Path = System.IO.Path.GetDirectoryName(Path)
+    If Path Is Nothing Then Path = ""
 
     Dim Dirs As String()
     Dim Ebenen(4) As String, i As Integer  ' max. 5 temp. Ebenen
