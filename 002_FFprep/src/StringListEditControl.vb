@@ -78,6 +78,8 @@ Public Class StringListEditControl
             End If
             If Me.FolderBrowserDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Me.TextBox1.Text = Me.FolderBrowserDialog.SelectedPath
+            ElseIf Me.TextBox1.Text.Length = 0 Then
+                Exit Sub
             End If
         End If
 
@@ -144,12 +146,14 @@ Public Class StringListEditControl
             'Ausgabe in Datei
             Try
                 ' False overwrites an existing file instead of appending to it.
-                Dim Writer As StreamWriter = New StreamWriter(filename, False, encode)
-                For Each item As String In Me.ListBox1.Items
-                    Writer.WriteLine(item)
-                Next
-                Writer.Close()
+                Using Writer As StreamWriter = New StreamWriter(filename, False, encode)
+                    For Each item As String In Me.ListBox1.Items
+                        Writer.WriteLine(item)
+                    Next
+                    Writer.Close()
+                End Using
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
 
             End Try
         Else
@@ -186,11 +190,12 @@ Public Class StringListEditControl
 
         'Eingabe aus Datei
         Try
-            Dim reader As StreamReader = New StreamReader(filename, encode)
-            While Not reader.EndOfStream
-                Me.ListBox1.Items.Add(reader.ReadLine)
-            End While
-            reader.Close()
+            Using reader As StreamReader = New StreamReader(filename, encode)
+                While Not reader.EndOfStream
+                    Me.ListBox1.Items.Add(reader.ReadLine)
+                End While
+                reader.Close()
+            End Using
         Catch ex As Exception
 
         End Try
