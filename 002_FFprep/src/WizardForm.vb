@@ -158,7 +158,7 @@ Public Class WizardForm
         End Get
         Set(ByVal Value As Boolean)
             ' Stays disabled while the selected tab is FirstPage, whatever Value is.
-            ButtonPrevious.Enabled = (Value AndAlso CurrentPage IsNot FirstPage)
+            ButtonPrevious.Enabled = (Value AndAlso _SelectedTab IsNot FirstPage)
         End Set
     End Property
 
@@ -221,7 +221,7 @@ Public Class WizardForm
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
         If Me.ActiveControl Is PagesControl OrElse PagesControl.Contains(Me.ActiveControl) Then
             ' Swallows Ctrl+Tab so the keyboard cannot switch the hidden tabs.
-            If (keyData And (Keys.Control Or Keys.Tab)) = (Keys.Control Or Keys.Tab) Then
+            If (keyData And Keys.KeyCode) = Keys.Tab AndAlso (keyData And Keys.Control) = Keys.Control Then
                 Return True
             End If
         End If
