@@ -69,6 +69,10 @@ Module FFSyncMain
                 End If
             End If
         Catch ex As Exception
+            Debug.WriteLine(Now & ": " & ex.Message)
+            If Not errorList Is Nothing Then
+                errorList.Add(New FileError("", ex.Message))
+            End If
         End Try
         theDLM.SQLExecute("", CommandType.TableDirect, "DLM_SE")
         Try
@@ -127,6 +131,7 @@ Module FFSyncMain
                 DbData.Close()
             End Try
         Catch e As Exception
+            errorList.Add(New FileError("", e.Message))
         End Try
         Dim strPathAndName As String
         For Each strPathAndName In li
@@ -291,9 +296,10 @@ Module FFSyncMain
                     theDLM.SQLExecute(strSqlDelete)
                 Catch e As Exception
                 End Try
-                ' Clearing the property sets makes GetProp open this entry's file on its first
-                ' call.
+                ' Clearing the property sets and the custom property list makes GetProp open this
+                ' entry's file and rebuild its list on its first call.
                 oPropSets = Nothing
+                CustomProperties = Nothing
                 Dim newId As Guid = Guid.NewGuid
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.Id), newId)
                 theDLM.SQLParam(Tables(TableIDs.DMS), DFN(FieldIDs.LastStatuschange), Now)
@@ -332,15 +338,20 @@ Module FFSyncMain
                 ' GetProp fills CustomProperties as a side effect and removes each entry it maps
                 ' to a fixed column, so this loop must run before the custom property rows are
                 ' written.
-                For Each df As FieldSpec In Tables(TableIDs.DMS).Fields
-                    If TypeOf df Is SEPropertyField Then
-                        Dim df2 As SEPropertyField = CType(df, SEPropertyField)
-                        Dim val As Object = GetProp(FileFromList, df2)
-                        theDLM.SQLParam(Tables(TableIDs.DMS), df2.Name, val)
+                Try
+                    For Each df As FieldSpec In Tables(TableIDs.DMS).Fields
+                        If TypeOf df Is SEPropertyField Then
+                            Dim df2 As SEPropertyField = CType(df, SEPropertyField)
+                            Dim val As Object = GetProp(FileFromList, df2)
+                            theDLM.SQLParam(Tables(TableIDs.DMS), df2.Name, val)
+                        End If
+                    Next
+                Finally
+                    ' Closes the property sets that GetProp opened for this entry.
+                    If Not oPropSets Is Nothing Then
+                        oPropSets.Close()
                     End If
-                Next
-                ' Closes the property sets that GetProp opened for this entry.
-                oPropSets.Close()
+                End Try
                 Dim strSqlInsert As String = theDLM.CreateInsertCommandText(Tables(TableIDs.DMS))
                 theDLM.SQLExecute(strSqlInsert)
                 ' Custom Properties ?
@@ -635,15 +646,14 @@ Module FFSyncMain
                                 DFN(FieldIDs.Checksum) & " LIKE '" & Checksum(RemoveMemberName(PathAndName)) & "%'"
         Try
             ' The result is taken as the number of rows removed; zero gives the "not in the
-            ' database" message, while an exception is recorded in errorList and an empty string
-            ' is returned.
+            ' database" message, while an exception returns its message.
             If CInt(theDLM.SQLExecute(StrSQL)) = 0 Then
                 Return trans.late(677, "Dokument ist nicht in der Datenbank enthalten")
             Else
                 DeleteCount += 1
             End If
         Catch e As Exception
-            errorList.Add(New FileError(PathAndName, e.Message))
+            Return e.Message
         End Try
         Return ""
     End Function
