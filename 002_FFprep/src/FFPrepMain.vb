@@ -646,58 +646,60 @@ Public Class FFPrepMain
 
         Dim Values As New Dictionary(Of String, String)
         Dim Xlsxls As SXLS = XLSCreateOpen(FNameEigenschaften, Fields)
+        Try
+            Dim CmdTxt As String = "SELECT * FROM " & DLM.Tables(DLM.TableName.AttributeConfig).Name
+            Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(CmdTxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
 
-        Dim CmdTxt As String = "SELECT * FROM " & DLM.Tables(DLM.TableName.AttributeConfig).Name
-        Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(CmdTxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
+            With dr
+                Try
+                    While .Read
+                        Dim Name As String = .Item("Name").ToString
+                        If Name IsNot Nothing Then
+                            ' Name and Meta together form the row key in the file.
+                            Index.Clear()
+                            Index.Add("Name", Name)
+                            Index.Add("Meta", .Item("Bezeichnung").ToString)
+                            Values.Clear()
+                            Values.Add("Name", Name)
+                            Values.Add("Art", .Item("ID_Nr").ToString)
+                            Values.Add("Meta", .Item("Bezeichnung").ToString)
+                            Values.Add("Anzeigen", .Item("Ja_Nein").ToString)
+                            Values.Add("UrsprungX", CDbl(.Item("UrsprungX")).ToString)
+                            Values.Add("UrsprungY", CDbl(.Item("UrsprungY")).ToString)
+                            Values.Add("Breite", CDbl(.Item("Breite")).ToString)
+                            Values.Add("Höhe", CDbl(.Item("Hoehe")).ToString)
+                            Values.Add("AnzahlZeichen", CDbl(.Item("MaxZeichen")).ToString)
+                            Values.Add("Bündigkeit", .Item("L_Z_R").ToString)
+                            Values.Add("Schriftart", .Item("Schriftart").ToString)
+                            Values.Add("Schriftgrad", CDbl(.Item("Schriftgrad")).ToString)
+                            Values.Add("Fett", .Item("Fett").ToString)
+                            Values.Add("Kursiv", .Item("Kursiv").ToString)
+                            Values.Add("Unterstrichen", .Item("Unterstrichen").ToString)
 
-        With dr
-            Try
-                While .Read
-                    Dim Name As String = .Item("Name").ToString
-                    If Name IsNot Nothing Then
-                        ' Name and Meta together form the row key in the file.
-                        Index.Clear()
-                        Index.Add("Name", Name)
-                        Index.Add("Meta", .Item("Bezeichnung").ToString)
-                        Values.Clear()
-                        Values.Add("Name", Name)
-                        Values.Add("Art", .Item("ID_Nr").ToString)
-                        Values.Add("Meta", .Item("Bezeichnung").ToString)
-                        Values.Add("Anzeigen", .Item("Ja_Nein").ToString)
-                        Values.Add("UrsprungX", CDbl(.Item("UrsprungX")).ToString)
-                        Values.Add("UrsprungY", CDbl(.Item("UrsprungY")).ToString)
-                        Values.Add("Breite", CDbl(.Item("Breite")).ToString)
-                        Values.Add("Höhe", CDbl(.Item("Hoehe")).ToString)
-                        Values.Add("AnzahlZeichen", CDbl(.Item("MaxZeichen")).ToString)
-                        Values.Add("Bündigkeit", .Item("L_Z_R").ToString)
-                        Values.Add("Schriftart", .Item("Schriftart").ToString)
-                        Values.Add("Schriftgrad", CDbl(.Item("Schriftgrad")).ToString)
-                        Values.Add("Fett", .Item("Fett").ToString)
-                        Values.Add("Kursiv", .Item("Kursiv").ToString)
-                        Values.Add("Unterstrichen", .Item("Unterstrichen").ToString)
+                            ' This is the same byte swap as the import, and applying it twice gives
+                            ' back the original value. A file exported here and read back therefore
+                            ' restores the stored colour. Example: stored 5649426 (hex 563412) is
+                            ' written as 1193046 (hex 123456).
+                            Dim Farbe As Integer = CInt(.Item("Farbe"))
+                            Dim R As Integer = (Farbe And 255) << 16
+                            Dim G As Integer = (Farbe And 65280)
+                            Dim B As Integer = (Farbe And 16711680) >> 16
+                            Farbe = B Or G Or R
+                            Values.Add("Farbe", Farbe.ToString)
+                            Xlsxls = XLSWrite(Xlsxls, Index, Fields, Values)
+                        Else
+                            Throw New Exception
+                        End If
+                    End While
+                Finally
+                    .Close()
+                    theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
+                End Try
+            End With
 
-                        ' This is the same byte swap as the import, and applying it twice gives
-                        ' back the original value. A file exported here and read back therefore
-                        ' restores the stored colour. Example: stored 5649426 (hex 563412) is
-                        ' written as 1193046 (hex 123456).
-                        Dim Farbe As Integer = CInt(.Item("Farbe"))
-                        Dim R As Integer = (Farbe And 255) << 16
-                        Dim G As Integer = (Farbe And 65280)
-                        Dim B As Integer = (Farbe And 16711680) >> 16
-                        Farbe = B Or G Or R
-                        Values.Add("Farbe", Farbe.ToString)
-                        Xlsxls = XLSWrite(Xlsxls, Index, Fields, Values)
-                    Else
-                        Throw New Exception
-                    End If
-                End While
-            Finally
-                .Close()
-                theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
-            End Try
-        End With
-
-        XLSClose(Xlsxls)
+        Finally
+            XLSClose(Xlsxls)
+        End Try
     End Sub
 
     ''' <summary>
@@ -995,94 +997,96 @@ Public Class FFPrepMain
 
         Dim Values As New Dictionary(Of String, String)
         Dim Xlsxls As SXLS = XLSCreateOpen(FNameKategorie, Fields)
+        Try
+            ' Ordering by the five counters puts each parent before its children, because -1 sorts
+            ' before 0: (2,-1,..) comes before (2,0,..). The import rebuilds the counters from row
+            ' order alone.
+            Dim CmdTxt As String = "SELECT * FROM " & KatTable(iKatGruppe).Name & _
+                String.Format(" ORDER BY [{0}], [{1}], [{2}], [{3}], [{4}]", _
+                DLM.KategorieColumn(DLM.Kategorie.KatA), _
+                DLM.KategorieColumn(DLM.Kategorie.KatB), _
+                DLM.KategorieColumn(DLM.Kategorie.KatC), _
+                DLM.KategorieColumn(DLM.Kategorie.KatD), _
+                DLM.KategorieColumn(DLM.Kategorie.KatE))
+            Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(CmdTxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
 
-        ' Ordering by the five counters puts each parent before its children, because -1 sorts
-        ' before 0: (2,-1,..) comes before (2,0,..). The import rebuilds the counters from row
-        ' order alone.
-        Dim CmdTxt As String = "SELECT * FROM " & KatTable(iKatGruppe).Name & _
-            String.Format(" ORDER BY [{0}], [{1}], [{2}], [{3}], [{4}]", _
-            DLM.KategorieColumn(DLM.Kategorie.KatA), _
-            DLM.KategorieColumn(DLM.Kategorie.KatB), _
-            DLM.KategorieColumn(DLM.Kategorie.KatC), _
-            DLM.KategorieColumn(DLM.Kategorie.KatD), _
-            DLM.KategorieColumn(DLM.Kategorie.KatE))
-        Dim dr As SqlClient.SqlDataReader = CType(theDLM.SQLExecute(CmdTxt, DLM.DBCmd.ReaderWithConnection, "DLM_SE", Nothing), SqlClient.SqlDataReader)
+            With dr
+                Try
+                    While .Read
+                        Dim Kat_A As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatA)))
+                        Dim Kat_B As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatB)))
+                        Dim Kat_C As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatC)))
+                        Dim Kat_D As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatD)))
+                        Dim Kat_E As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatE)))
+                        Dim Bezeichnung As String = .Item("Bezeichnung").ToString
+                        If Bezeichnung IsNot Nothing Then
+                            Dim KAX(4) As Integer
+                            KAX(0) = -1
+                            KAX(1) = -1
+                            KAX(2) = -1
+                            KAX(3) = -1
+                            KAX(4) = -1
+                            Dim K() As Integer = KAX
+                            K(0) = Kat_A
+                            K(1) = Kat_B
+                            K(2) = Kat_C
+                            K(3) = Kat_D
+                            K(4) = Kat_E
 
-        With dr
-            Try
-                While .Read
-                    Dim Kat_A As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatA)))
-                    Dim Kat_B As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatB)))
-                    Dim Kat_C As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatC)))
-                    Dim Kat_D As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatD)))
-                    Dim Kat_E As Integer = CInt(.Item(DLM.KategorieColumn(DLM.Kategorie.KatE)))
-                    Dim Bezeichnung As String = .Item("Bezeichnung").ToString
-                    If Bezeichnung IsNot Nothing Then
-                        Dim KAX(4) As Integer
-                        KAX(0) = -1
-                        KAX(1) = -1
-                        KAX(2) = -1
-                        KAX(3) = -1
-                        KAX(4) = -1
-                        Dim K() As Integer = KAX
-                        K(0) = Kat_A
-                        K(1) = Kat_B
-                        K(2) = Kat_C
-                        K(3) = Kat_D
-                        K(4) = Kat_E
+                            Dim nr As Integer = 4
+                            Dim cellbez(4) As String
+                            cellbez(0) = ""
+                            cellbez(1) = ""
+                            cellbez(2) = ""
+                            cellbez(3) = ""
+                            cellbez(4) = ""
+                            Dim CB() As String = cellbez
 
-                        Dim nr As Integer = 4
-                        Dim cellbez(4) As String
-                        cellbez(0) = ""
-                        cellbez(1) = ""
-                        cellbez(2) = ""
-                        cellbez(3) = ""
-                        cellbez(4) = ""
-                        Dim CB() As String = cellbez
+                            ' The label goes only into the column of the deepest used level, the last
+                            ' counter above -1, and the other level cells stay empty. Example:
+                            ' counters (2,0,-1,-1,-1) put the label under Kat_B. The import skips
+                            ' empty cells and counts only changed levels, so it reads this layout
+                            ' back.
+                            Do
+                                If K(nr) > -1 Then
+                                    CB(nr) = Bezeichnung
+                                    Exit Do
+                                End If
+                                nr -= 1
+                            Loop Until nr < 0
+                            Index.Clear()
+                            Index.Add("Kat_A", CB(0))
+                            Index.Add("Kat_B", CB(1))
+                            Index.Add("Kat_C", CB(2))
+                            Index.Add("Kat_D", CB(3))
+                            Index.Add("Kat_E", CB(4))
+                            Values.Clear()
+                            Values.Add("Kat_A", CB(0))
+                            Values.Add("Kat_B", CB(1))
+                            Values.Add("Kat_C", CB(2))
+                            Values.Add("Kat_D", CB(3))
+                            Values.Add("Kat_E", CB(4))
+                            Values.Add("Alias_a", .Item(DLM.DFN(69)).ToString)
+                            Values.Add("Alias_b", .Item(DLM.DFN(70)).ToString)
+                            Values.Add("Alias_c", .Item(DLM.DFN(71)).ToString)
+                            Values.Add("Alias_d", .Item(DLM.DFN(72)).ToString)
+                            Values.Add("Alias_e", .Item(DLM.DFN(73)).ToString)
+                            Values.Add("Alias_f", .Item(DLM.DFN(74)).ToString)
+                            Values.Add("Alias_g", .Item(DLM.DFN(75)).ToString)
+                            Xlsxls = XLSWrite(Xlsxls, Index, Fields, Values)
+                        Else
+                            Throw New Exception
+                        End If
+                    End While
+                Finally
+                    .Close()
+                    theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
+                End Try
+            End With
 
-                        ' The label goes only into the column of the deepest used level, the last
-                        ' counter above -1, and the other level cells stay empty. Example:
-                        ' counters (2,0,-1,-1,-1) put the label under Kat_B. The import skips
-                        ' empty cells and counts only changed levels, so it reads this layout
-                        ' back.
-                        Do
-                            If K(nr) > -1 Then
-                                CB(nr) = Bezeichnung
-                                Exit Do
-                            End If
-                            nr -= 1
-                        Loop Until nr < 0
-                        Index.Clear()
-                        Index.Add("Kat_A", CB(0))
-                        Index.Add("Kat_B", CB(1))
-                        Index.Add("Kat_C", CB(2))
-                        Index.Add("Kat_D", CB(3))
-                        Index.Add("Kat_E", CB(4))
-                        Values.Clear()
-                        Values.Add("Kat_A", CB(0))
-                        Values.Add("Kat_B", CB(1))
-                        Values.Add("Kat_C", CB(2))
-                        Values.Add("Kat_D", CB(3))
-                        Values.Add("Kat_E", CB(4))
-                        Values.Add("Alias_a", .Item(DLM.DFN(69)).ToString)
-                        Values.Add("Alias_b", .Item(DLM.DFN(70)).ToString)
-                        Values.Add("Alias_c", .Item(DLM.DFN(71)).ToString)
-                        Values.Add("Alias_d", .Item(DLM.DFN(72)).ToString)
-                        Values.Add("Alias_e", .Item(DLM.DFN(73)).ToString)
-                        Values.Add("Alias_f", .Item(DLM.DFN(74)).ToString)
-                        Values.Add("Alias_g", .Item(DLM.DFN(75)).ToString)
-                        Xlsxls = XLSWrite(Xlsxls, Index, Fields, Values)
-                    Else
-                        Throw New Exception
-                    End If
-                End While
-            Finally
-                .Close()
-                theDLM.SQLExecute("", DLM.DBCmd.cClose, "DLM_SE", Nothing)
-            End Try
-        End With
-
-        XLSClose(Xlsxls)
+        Finally
+            XLSClose(Xlsxls)
+        End Try
     End Sub
 
     Private Sub createImportTable(ByVal ListOfFields As Dictionary(Of String, DLM.FieldSpec))
