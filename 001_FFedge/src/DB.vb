@@ -149,7 +149,7 @@ Friend Module DB
         Public Shared Function toLocal(ByVal Filename As String) As String
             If Not isUNC(Filename) Then Return Filename
             For Each si As Scripting.Drive In New Scripting.FileSystemObject().Drives
-                If si.ShareName IsNot Nothing AndAlso Filename.ToLower.StartsWith(si.ShareName.ToLower) Then
+                If Not String.IsNullOrEmpty(si.ShareName) AndAlso Filename.ToLower.StartsWith(si.ShareName.ToLower) Then
                     Return si.Path & "\" & Filename.Substring(si.ShareName.Length).TrimStart("\"c)
                 End If
             Next

@@ -1186,7 +1186,7 @@ Public Class AddToDBForm
                 Dim objFSO As Scripting.FileSystemObject = New Scripting.FileSystemObjectClass
                 Dim objOutFolder As Scripting.Drive
                 For Each objOutFolder In objFSO.Drives
-                    If (Not objOutFolder.ShareName Is Nothing) AndAlso Filename.ToLower().StartsWith(objOutFolder.ShareName.ToLower()) Then
+                    If Not String.IsNullOrEmpty(objOutFolder.ShareName) AndAlso Filename.ToLower().StartsWith(objOutFolder.ShareName.ToLower()) Then
                         Dim restpfad As String = Filename.Substring(objOutFolder.ShareName.Length)
                         If restpfad.StartsWith("\") Then
                             Return objOutFolder.Path & restpfad

@@ -889,7 +889,7 @@ Module FFSyncMain
                 Dim fso As New Scripting.FileSystemObject
                 Dim si As Scripting.Drive
                 For Each si In fso.Drives
-                    If Not si.ShareName Is Nothing Then
+                    If Not String.IsNullOrEmpty(si.ShareName) Then
                         If Filename.ToLower.StartsWith(si.ShareName.ToLower) Then
                             Dim rest As String = Filename.Substring(si.ShareName.Length)
                             If rest.StartsWith("\") Then
