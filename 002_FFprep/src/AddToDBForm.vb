@@ -562,9 +562,10 @@ Public Class AddToDBForm
             End If
 
             For Each filename As String In liste
-                ' Cleared so that GetProp opens the property sets of this entry and not the
-                ' previous one.
+                ' Cleared so that GetProp opens the property sets of this entry and rebuilds its
+                ' custom property list, and not those of the previous one.
                 oPropSets = Nothing
+                CustomProperties = Nothing
                 Dim dfGuid As Guid = Guid.NewGuid
                 _dlm.clearSQLParams()
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(1), dfGuid)
@@ -600,16 +601,18 @@ Public Class AddToDBForm
                 End If
                 _dlm.SQLParam(dlm.Tables(0), dlm.dfn(31), eAuszeichnungsStatus)
 
-                For Each df As DLM.FieldSpec In dlm.Tables(0).Fields
-                    If TypeOf df Is DLM.SEPropertyField Then
-                        'Die Eigenschaft in die DB eintragen
-                        Dim dbf As DLM.SEPropertyField = DirectCast(df, DLM.SEPropertyField)
-                        Dim Value As Object = GetProp(filename, dbf)
-                        _dlm.SQLParam(dlm.Tables(0), dbf.Name, Value)
-                    End If
-                Next
-
-                oPropSets.Close()
+                Try
+                    For Each df As DLM.FieldSpec In dlm.Tables(0).Fields
+                        If TypeOf df Is DLM.SEPropertyField Then
+                            'Die Eigenschaft in die DB eintragen
+                            Dim dbf As DLM.SEPropertyField = DirectCast(df, DLM.SEPropertyField)
+                            Dim Value As Object = GetProp(filename, dbf)
+                            _dlm.SQLParam(dlm.Tables(0), dbf.Name, Value)
+                        End If
+                    Next
+                Finally
+                    If Not oPropSets Is Nothing Then oPropSets.Close()
+                End Try
                 Dim Sql As String = _dlm.CreateInsertCommandText(dlm.Tables(0))
                 _dlm.SQLExecute(Sql, 1, "DLM_SE", Nothing)
                 ' GetProp has already removed the custom properties that map to fixed columns.
