@@ -27,7 +27,7 @@ Public Class FFSyncTests
             Dim asm As String = IO.Path.Combine(folder, "getriebe.asm")
             IO.File.WriteAllLines(welle, {"[File]", "CreatedVersion|105", "[PropertySet SummaryInformation]", "Title||String|Welle",
                                           "[PropertySet Custom]", "DLM_Gewicht||Double|1.5", "Kunde||String|Muster"})
-            IO.File.WriteAllLines(asm, {"[PropertySet SummaryInformation]", "Title||String|Getriebe", "[Family]", "Var1", "Var2", "[Links]", welle & "|0|2"})
+            IO.File.WriteAllLines(asm, {"[PropertySet SummaryInformation]", "Title||String|Getriebe", "[PropertySet Custom]", "DLM_Gewicht||Double|2.5", "[Family]", "Var1", "Var2", "[Links]", welle & "|0|2"})
             IO.File.WriteAllText(IO.Path.Combine(folder, "sub", "blatt.pdf"), "%PDF")
             IO.File.WriteAllText(IO.Path.Combine(folder, "getriebe.cfg"), "")
             Dim docs As String = "SELECT " & String.Join(", ", DFN(FieldIDs.Filename), DFN(FieldIDs.Titel), DFN(FieldIDs.Gewicht), DFN(FieldIDs.SEVersion), DFN(FieldIDs.Level0)) &
@@ -35,7 +35,7 @@ Public Class FFSyncTests
             Dim ofDocs As String = " JOIN " & Tables(TableIDs.DMS).Name & " d ON d.Id = x.Id WHERE d." & DFN(FieldIDs.PathAndName) & " LIKE @PathAndName"
 
             Assert.Equal(0, RunFFSync(folder))
-            Assert.Equal({"blatt.pdf||0|-1|sub", "getriebe.asm|Getriebe||0|", "getriebe.asm!Var1|Getriebe||0|", "getriebe.asm!Var2|Getriebe||0|", "welle.par|Welle|1.5|105|"},
+            Assert.Equal({"blatt.pdf||0|-1|sub", "getriebe.asm|Getriebe|2.5|0|", "getriebe.asm!Var1|Getriebe|2.5|0|", "getriebe.asm!Var2|Getriebe|2.5|0|", "welle.par|Welle|1.5|105|"},
                          Rows(dlm, folder, docs))
             Assert.Equal({"Kunde|Muster"}, Rows(dlm, folder, "SELECT x.Name, x.SWert FROM " & Tables(TableIDs.DMSCustomProps).Name & " x" & ofDocs))
             Assert.Equal({"welle.par|2"}, Rows(dlm, folder, "SELECT x.LinkDateiname, x.Anzahl FROM " & Tables(TableIDs.DMSasmLinks).Name & " x" & ofDocs))

@@ -69,6 +69,11 @@ Partial Public Class FFedgeTests
         Assert.Equal(Pfad("orig.par"), doc.FullName)
         Assert.Contains("Title|2|String|Orig", IO.File.ReadAllText(Pfad("kopie.par")))
         Assert.Equal("Orig", Wert("SELECT " & DFN(FieldIDs.Titel) & " FROM " & Tables(0).Name, Pfad("kopie.par")))
+        ' A copy that cannot be written into a missing folder gets no row.
+        CmdDateiDialog(Pfad("fehlt/kopie.par"))
+        WfSenden(8)
+        Assert.Contains("Menü FFedge : Save or Copy!", Dialoge)
+        Assert.Null(Wert("SELECT " & DFN(FieldIDs.Titel) & " FROM " & Tables(0).Name, Pfad("fehlt/kopie.par")))
     End Sub
 
     <Fact>

@@ -132,6 +132,12 @@ Partial Public Class FFedgeTests
         Assert.Contains("Revision|2|String|A", IO.File.ReadAllText(Pfad("rev-A.par")))
         Assert.Equal("A", Wert("SELECT " & DFN(FieldIDs.RevBez) & " FROM " & Tables(0).Name, Pfad("rev-A.par")))
         Assert.True(Offen(Pfad("rev-A.par")))
+        ' A file named only by its revision gets the new revision appended.
+        Datei("B.par", "[PropertySet ProjectInformation]", "Revision|2|String|B")
+        App.Documents.Open(Pfad("B.par"))
+        WfAntwort(Of FFedge.NewRevisionForm)(Sub(f) f.ButtonOK.PerformClick())
+        WfSenden(12)
+        Assert.Equal(Pfad("B-C.par"), App.ActiveDocument.FullName)
     End Sub
 
     <Fact>
