@@ -138,6 +138,19 @@ Partial Public Class FFedgeTests
         WfAntwort(Of FFedge.NewRevisionForm)(Sub(f) f.ButtonOK.PerformClick())
         WfSenden(12)
         Assert.Equal(Pfad("B-C.par"), App.ActiveDocument.FullName)
+        ' A released document whose new revision cannot be written is closed; later saves are still stamped.
+        Datei("frei.par", "[PropertySet Custom]", "DLM_Statusnummer|2|String|3")
+        App.Documents.Open(Pfad("frei.par"))
+        WfAntwort(Of FFedge.NewRevisionForm)(Sub(f)
+                                                 f.myPathAndName = Pfad("fehlt/frei-A.par")
+                                                 f.ButtonOK.PerformClick()
+                                             End Sub)
+        WfSenden(12)
+        Assert.Contains("Revisionierung", Dialoge)
+        Datei("danach.par", "[Models]", "Stift|7850|0.0001|0.05")
+        Dim danach = App.Documents.Open(Pfad("danach.par"))
+        danach.Save()
+        Assert.Equal(0.785, CDbl(danach.Properties.Item("Custom").Item("DLM_Gewicht").Value), 6)
     End Sub
 
     <Fact>
