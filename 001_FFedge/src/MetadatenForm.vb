@@ -214,10 +214,9 @@ Partial Friend Class MetadatenForm
             Dim rdr As SqlDataReader = CType(DB.GlobalDLM.SQLExecute(cmd, DLM.SQLTask.Reader, "DLM_SE", Nothing), SqlDataReader)
             Try
 
-                ' TimeSpan counts 100 ns ticks, so the configured seconds are multiplied by
-                ' 10,000,000. For example, 5 gives 50,000,000 ticks, which is 5 seconds. A setting
-                ' of 0 cuts the list off right after the first rows.
-                Dim maxdelay As New TimeSpan(DB.Config.AsInteger(Configuration.ConfigItem.ADOMaxVerzoegerungDokW) * 10000000L)
+                ' The configured seconds become ticks. A setting of 0 cuts the list off right after
+                ' the first rows.
+                Dim maxdelay As New TimeSpan(DB.Config.AsInteger(Configuration.ConfigItem.ADOMaxVerzoegerungDokW) * TimeSpan.TicksPerSecond)
                 Dim Anfang As Date = Date.Now
                 While rdr.Read()
                     Dim NeuerEintrag As String
