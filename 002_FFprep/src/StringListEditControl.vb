@@ -150,7 +150,6 @@ Public Class StringListEditControl
                     For Each item As String In Me.ListBox1.Items
                         Writer.WriteLine(item)
                     Next
-                    Writer.Close()
                 End Using
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
@@ -194,7 +193,6 @@ Public Class StringListEditControl
                 While Not reader.EndOfStream
                     Me.ListBox1.Items.Add(reader.ReadLine)
                 End While
-                reader.Close()
             End Using
         Catch ex As Exception
 
