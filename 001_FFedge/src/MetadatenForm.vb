@@ -462,20 +462,19 @@ Partial Friend Class MetadatenForm
             If value.isSaved Then
                 ' Unsaved documents keep whatever image is already shown.
                 Dim fi As New FileInfo(value.getPathAndNameReal)
+                Dim altesBild As System.Drawing.Image = picPreview.Image
                 Try
                     picPreview.Width = Panel2.Width
                     picPreview.Height = Panel2.Height
                     Dim bmp As System.Drawing.Bitmap = FileThumbnail.ExtractThumbNail(fi, New System.Drawing.Size(Panel2.Width, Panel2.Height))
-                    Dim altesBild As System.Drawing.Image = picPreview.Image
                     picPreview.Image = bmp
-                    If altesBild IsNot Nothing AndAlso altesBild IsNot bmp Then altesBild.Dispose()
                     picPreview.Dock = DockStyle.Fill
                 Catch ex As Exception
                     ' If thumbnail extraction fails, the preview is cleared and no error is shown.
-                    Dim altesBildFehler As System.Drawing.Image = picPreview.Image
                     picPreview.Image = Nothing
-                    If altesBildFehler IsNot Nothing Then altesBildFehler.Dispose()
                 End Try
+                ' The replaced picture is released in either case.
+                If altesBild IsNot Nothing Then altesBild.Dispose()
             End If
 
             'Rechte zum Kategorisieren
