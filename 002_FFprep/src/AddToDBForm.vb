@@ -541,7 +541,6 @@ Public Class AddToDBForm
     ''' </summary>
     Private Function AddSldEdgeDoks(ByVal BaseFileName As String, ByVal oRevManager As RevisionManager.Application) As String
         Try
-            CustomProperties = Nothing
             oPropSets = Nothing
             Dim oCompDoc As RevisionManager.Document
             Dim liste As New List(Of String)

@@ -267,7 +267,6 @@ Module FFSyncMain
     End Function
     Private Function AddSldEdgeDoks(ByVal BaseFileName As String, ByVal oRevManager As RevisionManager.Application) As String
         Try
-            CustomProperties = Nothing
             oPropSets = Nothing
             Dim FileList As New List(Of String)
             FileList.Add(BaseFileName)
