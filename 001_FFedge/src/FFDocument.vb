@@ -1291,6 +1291,7 @@ Partial Friend Class FFDocument
                 Gewicht = getGewichtPartDocument(SEDoc)
 
             Case SolidEdgeFramework.DocumentTypeConstants.igSyncSheetMetalDocument
+                Gewicht = getGewichtSheetMetalDocument(SEDoc)
 
             Case SolidEdgeFramework.DocumentTypeConstants.igSyncAssemblyDocument
                 Gewicht = getGewichtAssemblyDocument(SEDoc)
