@@ -429,7 +429,7 @@ Friend Class ImportExportForm
     Private Function TPLRead(Values As Dictionary(Of [String], [String]), Index As Dictionary(Of [String], [String]), readerFileName As [String]) As Dictionary(Of [String], [String])
         Dim Data As New Dictionary(Of [String], [String])()
         ' Any exception results in an empty dictionary, which Import_Click reports as "no data
-        ' found".
+        ' found". Only the rows whose index column holds the document's index value are read.
         Try
             Dim fileName As String = replaceTemplates(Values, readerFileName)
 
@@ -438,11 +438,12 @@ Friend Class ImportExportForm
                 Dim SelectStm3 As String = "Select * FROM import "
                 Dim SQLWhere As String = ""
                 For Each feld As KeyValuePair(Of [String], [String]) In Index
-                    SQLWhere = SQLWhere + String.Format("WHERE {0} = {1}", feld.Key, feld.Value)
+                    SQLWhere = SQLWhere + String.Format("WHERE [{0}] = @Index", feld.Key)
+                    DB.GlobalDLM.SQLParam(Nothing, "Index", If(feld.Value, ""))
                 Next
 
                 Dim userReader As System.Data.SqlClient.SqlDataReader
-                userReader = DB.GlobalDLM.SQLExecute(SelectStm3, 3, "DLM_SE", Nothing)
+                userReader = DB.GlobalDLM.SQLExecute(SelectStm3 & SQLWhere, 3, "DLM_SE", Nothing)
 
                 While userReader.Read()
                     For Each feld As [String] In Values.Keys
