@@ -455,6 +455,7 @@ Friend Class ImportExportForm
             End If
 
         Catch ex As Exception
+            Data.Clear()
         End Try
 
         Return Data
