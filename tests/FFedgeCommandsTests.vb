@@ -193,6 +193,25 @@ Partial Public Class FFedgeTests
         doc.Save()
         doc.Close(False)
         Assert.Equal("Flansch", Wert("SELECT " & DFN(FieldIDs.Kategorie) & " FROM " & Tables(0).Name, Pfad("meta.par")))
+        ' A drawing takes over its model's revision; the model's revision date leaves it as it is.
+        Datei("modell.par", "[PropertySet ProjectInformation]", "Revision||String|B", "[PropertySet Custom]", CustomPropertyName(FieldIDs.RevDatum) & "||Date|2026-01-02")
+        Datei("blatt.dft", "[Links]", Pfad("modell.par"), "[Sheets]", "Blatt1|1|")
+        Dim dft = App.Documents.Open(Pfad("blatt.dft"))
+        FFedge.DB.MetaDaten = New FFedge.MetadatenForm
+        Dim uebernommen As Boolean = False
+        WfAntwort(Of FFedge.ModelToDraftForm)(Sub(f) f.AcceptButton.PerformClick())
+        WfAntwort(Of FFedge.MetadatenForm)(Sub(f)
+                                               If uebernommen Then Return
+                                               uebernommen = True
+                                               ' Later, as the answering timer is not called again while it runs.
+                                               f.BeginInvoke(New Action(Sub()
+                                                                            CType(f.Controls.Find("ButtonModelToDraft", True)(0), Button).PerformClick()
+                                                                            f.AcceptButton.PerformClick()
+                                                                        End Sub))
+                                           End Sub)
+        CmdSenden(0)
+        FFedge.DB.MetaDaten = Nothing
+        Assert.Equal("B", dft.Properties.Item("ProjectInformation").Item("Revision").Value)
     End Sub
 
     <Fact>

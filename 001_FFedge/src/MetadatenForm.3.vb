@@ -269,7 +269,8 @@ Partial Friend Class MetadatenForm
             ElseIf PName = DLM.DFN(FieldIDs.num_RevisionsIndex) Then
               RevText.Text = PValue
             ElseIf PName = DLM.DFN(FieldIDs.num_DatumDerRevision) Then
-              RevBez.Text = PValue
+              ' The form has no field for the revision date: OnClosed stamps it when the
+              ' revision changes.
 
             ElseIf PName = DLM.DFN(FieldIDs.Dok_alias_A) Then
               cbAliasA.Text = PValue
