@@ -226,6 +226,8 @@ Public Class FFprepTests
     Public Sub KonfigurierenSavesWhatEachTabEditsOnOK()
         Dim main As FFPrepMain = Hauptfenster()
         Dim gesehen As New List(Of String)
+        ' A list file that another program holds open can't be imported: the list stays as it was.
+        Dim gesperrt As New FileStream(Datei("liste.txt", "Lager"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
         Mit(Sub() Klick(main, "ButtonConfigure"),
             Function(f)
                 gesehen.Add(f.GetType.Name)
@@ -236,6 +238,7 @@ Public Class FFprepTests
                     Teil(Of TextBox)(Teil(Of Object)(f, liste), "TextBox1").Text = "Welle"
                     Klick(Teil(Of Object)(f, liste), "btnAdd")
                 Next
+                Klick(Teil(Of Object)(f, "gbKategorieList"), "btnImport")
                 Teil(Of CheckBox)(f, "cbST1").Checked = True
                 Teil(Of TextBox)(f, "tbST1Name").Text = "Normteile"
                 Teil(Of TextBox)(f, "TextBoxTitel").Text = "Benennung"
@@ -249,8 +252,10 @@ Public Class FFprepTests
                 Teil(Of RadioButton)(f, "rbProperties").PerformClick()
                 Klick(f, "BtnOK")
                 Return True
-            End Function, _Dir)
+            End Function, _Dir, Path.Combine(_Dir, "liste.txt"))
+        gesperrt.Close()
         Assert.Equal({"ConfigForm", "DNbyPropertiesSetup"}, gesehen)
+        Assert.Contains(_Boxen, Function(b) b.Contains("liste.txt"))
         Dim c As ConfigClass = Konfiguration()
         Assert.Equal({_Dir, "True", "Normteile", "Welle", "Benennung", "Kostenstelle", "127.0.0.1", "-", "40", "1", "3", "True"},
             {ConfigItem.WatchedFolderList, ConfigItem.KI_ST1, ConfigItem.St1Name, ConfigItem.KategorieListe, ConfigItem.KI_Title, ConfigItem.UserFieldName01,

@@ -183,7 +183,9 @@ Public Class StringListEditControl
             End If
         End With
         ' The list is cleared before reading, so an import replaces the entries instead of merging
-        ' them, and ItemsChanged is raised afterwards either way.
+        ' them, and ItemsChanged is raised afterwards. A file that can't be read leaves the list as
+        ' it was.
+        Dim oldItems As New ArrayList(Me.ListBox1.Items)
         Me.ListBox1.Items.Clear()
         Dim encode As New System.Text.UTF8Encoding(True)
 
@@ -195,7 +197,10 @@ Public Class StringListEditControl
                 End While
             End Using
         Catch ex As Exception
-
+            Me.ListBox1.Items.Clear()
+            Me.ListBox1.Items.AddRange(oldItems.ToArray)
+            MessageBox.Show(ex.Message)
+            Exit Sub
         End Try
         RaiseEvent ItemsChanged(Me)
 
